@@ -1,0 +1,259 @@
+Imports System.Data.SqlClient
+Imports System.Data
+Imports System.Text.ASCIIEncoding
+Partial Public Class k8BAn9
+
+    'regresa un Entero
+    Public Function f1C9Zb(bankCode As String) As Integer
+        Dim lRetCode As Integer
+        Try
+            Dim lsqlstr As String
+
+            ' When DbServerType is "9" the table is qualified with the company database name and
+            ' every identifier is quoted; otherwise ODSC is read unqualified from the current
+            ' database.
+            If fCompany.DbServerType = "9" Then
+                ' Single quotes are doubled so a bank code containing an apostrophe stays inside
+                ' the string literal.
+                lsqlstr = "SELECT ""AbsEntry"" FROM """ & fCompany.CompanyDB & """.""ODSC"" WHERE ""BankCode""='" & Replace(bankCode, "'", "''") & "'"
+            Else
+                lsqlstr = "SELECT ""AbsEntry"" FROM ODSC WHERE ""BankCode""='" & Replace(bankCode, "'", "''") & "'"
+            End If
+            Dim oRecordSet = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
+            oRecordSet.DoQuery(lsqlstr)
+
+
+            ' Only the first column of the first row is read; -1 is returned both when nothing
+            ' matches and on any error.
+            If oRecordSet.EoF = False Then
+                lRetCode = oRecordSet.Fields.Item(0).Value
+            Else
+                lRetCode = -1
+            End If
+
+        Catch ex As Exception
+            lRetCode = -1
+        End Try
+
+        Return lRetCode
+    End Function
+
+
+    'regresa un Entero
+    Public Function Pn59Bw(tableId As String, aliasId As String) As Integer
+        Dim lRetCode As Integer
+        Dim oRecordSet
+        Dim lsqlstr As String = ""
+        Try
+
+
+            If fCompany.DbServerType = "9" Then
+                ' The column names differ in case between the two branches (FieldID/TableID versus
+                ' FieldId/TableId).
+                lsqlstr = "SELECT ""FieldID"" FROM """ & fCompany.CompanyDB & """.""CUFD"" WHERE ""TableID"" ='" & Replace(tableId, "'", "''") & "' AND ""AliasID"" = '" & Replace(aliasId, "'", "''") & "'"
+            Else
+                lsqlstr = "SELECT ""FieldId"" FROM ""CUFD"" WHERE ""TableId"" ='" & Replace(tableId, "'", "''") & "' AND ""AliasId"" = '" & Replace(aliasId, "'", "''") & "'"
+            End If
+            oRecordSet = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
+            oRecordSet.DoQuery(lsqlstr)
+
+            If oRecordSet.EoF = False Then
+                lRetCode = oRecordSet.Fields.Item(0).Value
+            Else
+                lRetCode = -1
+            End If
+        Catch ex As Exception
+            ' The failing query text is logged with the message.
+            Utilitario.Util_Log.Escribir_Log("getIdUserField , Error: " & ex.Message.ToString & " Qry: " & lsqlstr, "FuncionesB1")
+            lRetCode = -1
+        End Try
+        Return lRetCode
+    End Function
+
+    Public Function Wr26Nd(pVal As Object)
+        Try
+            Return fPappl.Forms.Item(pVal.FormUID)
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    Public Function Wm42Fg()
+        Try
+            Return fPappl.Forms.ActiveForm()
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    Public Function a3EGo8(pVal As Object)
+        Try
+            Return Wr26Nd(pVal).Items.Item(pVal.ItemUID)
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    Public Function i9ERs8(query As String)
+        Dim oRs = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
+        Try
+            ' Query errors are swallowed, so the caller always gets the recordset object and must
+            ' not assume the query ran.
+            oRs.DoQuery(query)
+        Catch ex As Exception
+
+        End Try
+
+        Return oRs
+    End Function
+    Public Function Ls4m1J(query As String, company As Object)
+        Dim oRs = company.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
+        Try
+            oRs.DoQuery(query)
+        Catch ex As Exception
+
+        End Try
+
+        Return oRs
+    End Function
+
+    Public Function g2L6Yc(query As String, fieldName As String, company As Object, Optional defaultValue As String = "") As String
+        ' The default is assigned first so it is what comes back if any later step throws.
+        g2L6Yc = defaultValue
+        Try
+            Dim oRs = Ls4m1J(query, company)
+            g2L6Yc = Sw53As(oRs.Fields.Item(fieldName).Value, False, defaultValue)
+            Zq06Mp(oRs)
+        Catch ex As Exception
+
+        End Try
+    End Function
+
+
+    Public Function a9ADf4(query As String, fieldName As String, Optional defaultValue As String = "") As String
+        a9ADf4 = defaultValue
+        Try
+            Dim oRs = i9ERs8(query)
+            a9ADf4 = Sw53As(oRs.Fields.Item(fieldName).Value, False, defaultValue)
+            Zq06Mp(oRs)
+        Catch ex As Exception
+            Utilitario.Util_Log.Escribir_Log("getRSvalue Catch:" & ex.Message.ToString & "-QUERY: " & query, "FuncionesB1")
+        End Try
+
+    End Function
+
+    Public Function o3YSm6(query As String, Optional fieldIndex As Integer = 0, Optional defaultValue As String = "") As String
+        o3YSm6 = defaultValue
+        Try
+            Dim oRs = i9ERs8(query)
+            o3YSm6 = Sw53As(oRs.Fields.Item(fieldIndex).Value, False, defaultValue)
+            Zq06Mp(oRs)
+        Catch ex As Exception
+
+
+        End Try
+    End Function
+
+    Function Cp65Df(combo As Object, Optional byValue As Boolean = True, Optional defaultValue As String = "") As String
+        Cp65Df = defaultValue
+        Try
+            If byValue Then
+                ' Any exception reading the selection, such as when nothing is selected, leaves
+                ' the default in place.
+                Cp65Df = combo.Selected.Value
+            Else
+                Cp65Df = combo.Selected.Description
+            End If
+
+        Catch ex As Exception
+
+        End Try
+    End Function
+
+    Sub Hk12Rx(pVal As Object, Optional column As String = "")
+        Try
+            ' The event object is read for both the target item and the chooser's SelectedObjects;
+            ' only row 0 of the selection is used.
+            Dim oForm As Object = pVal
+            If column = "" Then
+                ' With no column name, column index 0 of the selection is copied.
+                Wr26Nd(pVal).Items.Item(pVal.ItemUID).Specific.String = oForm.SelectedObjects.GetValue(0, 0)
+            Else
+                Wr26Nd(pVal).Items.Item(pVal.ItemUID).Specific.String = oForm.SelectedObjects.GetValue(column, 0)
+            End If
+        Catch ex As Exception
+
+        End Try
+
+    End Sub
+
+    Public Function z7B2Xg(accountValue As String, fromType As Go8x9D, toType As Go8x9D) As String
+        z7B2Xg = ""
+        Try
+            Dim to_vcQry As String = ""
+
+            Dim from_vcCamp As String = ""
+            ' If fromType matches no case, the WHERE column stays empty, the query fails, and the
+            ' result is "".
+            If fromType = Go8x9D.AcctCode Then
+                from_vcCamp = "AcctCode"
+            End If
+            If fromType = Go8x9D.AcctName Then
+                from_vcCamp = "AcctName"
+            End If
+            If fromType = Go8x9D.FormatCode Then
+                from_vcCamp = "FormatCode"
+            End If
+            If fromType = Go8x9D.SegmentedCode Then
+                ' Dashes are stripped and the value is matched against FormatCode, e.g. "1-100-01"
+                ' is searched as "110001".
+                from_vcCamp = "FormatCode"
+                accountValue = accountValue.Replace("-", "")
+            End If
+
+            If toType = Go8x9D.AcctCode Then
+                to_vcQry = "AcctCode"
+            End If
+            If toType = Go8x9D.AcctName Then
+                to_vcQry = "AcctName"
+            End If
+            If toType = Go8x9D.FormatCode Then
+                to_vcQry = "FormatCode"
+            End If
+            If toType = Go8x9D.SegmentedCode Then
+                ' Cuenta is built by the query below: segments are joined with "-", and null
+                ' segments are skipped, e.g. segment_0 "1", segment_1 "100", others null gives
+                ' "1-100".
+                to_vcQry = "Cuenta"
+            End If
+
+
+            Dim vcSql As String = ""
+            vcSql &= "SELECT AcctCode, AcctName, FormatCode, segment_0 + "
+            vcSql &= "case when not segment_1 is null then '-' + segment_1 else '' end + "
+            vcSql &= "case when not segment_2 is null then '-' + segment_2 else '' end + "
+            vcSql &= "case when not segment_3 is null then '-' + segment_3 else '' end + "
+            vcSql &= "case when not segment_4 is null then '-' + segment_4 else '' end + "
+            vcSql &= "case when not segment_5 is null then '-' + segment_5 else '' end + "
+            vcSql &= "case when not segment_6 is null then '-' + segment_6 else '' end + "
+            vcSql &= "case when not segment_7 is null then '-' + segment_7 else '' end + "
+            vcSql &= "case when not segment_8 is null then '-' + segment_8 else '' end + "
+            vcSql &= "case when not segment_9 is null then '-' + segment_9 else '' end "
+            vcSql &= "as Cuenta FROM OACT WHERE " & from_vcCamp & " = '" & Replace(accountValue, "'", "''") & "'"
+
+            ' No matching account yields "".
+            z7B2Xg = a9ADf4(vcSql, to_vcQry)
+        Catch ex As Exception
+
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Always returns Nothing.
+    ''' </summary>
+    Friend Shared Function Qf1m9Z() As Object()
+        Dim h As Object() = Nothing
+        Return h
+    End Function
+
+End Class
