@@ -1,21 +1,4 @@
-Partial Public Class Funciones
-
-#Region " - Prop Variables - "
-    ' Variables privadas de tipo Objetos 
-    Private fCompany As Object
-    Private fPappl As Object
-    Private ReadOnly BoMessageTime As Object
-    Private ReadOnly BoStatusBarMessageType As Object
-#End Region
-
-#Region " - Prop Public Variables - "
-    ' Variables publicas para configurar comportamiento
-    Public mostrarMensajesExito As Boolean
-    ''' <summary>
-    ''' Both flags start False, so no status bar text appears unless the caller sets them.
-    ''' </summary>
-    Public mostrarMensajesError As Boolean
-#End Region
+Partial Public Class k8BAn9
 
 #Region " - Class Options - "
     ' ----------------------------------------------------------------------------------------------------
@@ -86,7 +69,7 @@ Partial Public Class Funciones
 
         Try
             ' Traigo FieldID del campo en determinada tabla
-            Dim sFieldID As String = d4N8Xb(sTabla, sCampo)
+            Dim sFieldID As String = getCampoID(sTabla, sCampo)
 
             ' Si hay elemento, creo objeto de campo y traigo datos
             If sFieldID <> "" Then

@@ -1,11 +1,4 @@
-Partial Public Class FuncionesB1
-
-#Region "Variables Globales"
-    Private fCompany As Object
-    Public grupoQueryBusqF As String
-    Private Utilitario As Object
-
-#End Region
+Partial Public Class k8BAn9
 
 #Region "Business Objects"
 
@@ -21,7 +14,7 @@ Partial Public Class FuncionesB1
 
             oItem = TipoFila.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserQueries)
             oItem.Query = sql
-            oItem.QueryCategory = getQueryCategory(queryCategoryName, TipoFila)
+            oItem.QueryCategory = getIdQueryCat2(queryCategoryName, TipoFila)
             oItem.QueryDescription = Sqlname
             ErrCode = oItem.Add
 
@@ -30,7 +23,7 @@ Partial Public Class FuncionesB1
             End If
 
             ' This runs whether or not Add returned an error code.
-            updateObjeto(oItem)
+            Zq06Mp(oItem)
         Catch ex As Exception
 
         End Try
@@ -41,13 +34,13 @@ Partial Public Class FuncionesB1
         Try
             ' The category is created only when the lookup returns -1, so repeated calls do not
             ' add duplicates.
-            If getQueryCategory(QueryCategoryName) = -1 Then
+            If getIdQueryCat(QueryCategoryName) = -1 Then
                 Dim Category As Object
                 Category = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oQueryCategories)
                 Category.Name = QueryCategoryName
                 Category.Permissions = permisos
                 Category.Add()
-                updateObjeto(Category)
+                Zq06Mp(Category)
             End If
         Catch ex As Exception
 
@@ -60,13 +53,13 @@ Partial Public Class FuncionesB1
     ''' </summary>
     Public Sub createQueryCategory(ByVal QueryCategoryName As String, ByVal TipoFila As Object, Optional ByVal permisos As String = "YYYYYYYYYYYYYYYYYYYY")
         Try
-            If getQueryCategory(QueryCategoryName, TipoFila) = -1 Then
+            If getIdQueryCat2(QueryCategoryName, TipoFila) = -1 Then
                 Dim Category As Object
                 Category = TipoFila.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oQueryCategories)
                 Category.Name = QueryCategoryName
                 Category.Permissions = permisos
                 Category.Add()
-                updateObjeto(Category)
+                Zq06Mp(Category)
             End If
         Catch ex As Exception
 
@@ -80,10 +73,10 @@ Partial Public Class FuncionesB1
     Public Function createFormBusquedaFrmt(ByVal QueryName As String, ByVal descrip As String, ByVal ID_Formulario As String, ByVal idItem As String, Optional ByVal columnID As String = "-1", Optional ByVal refresh As Boolean = False, Optional ByVal fieldRefresh As String = "", Optional ByVal forceUpdate As Boolean = True) As Boolean
         Dim salida As Boolean = False
         Try
-            createQuery(QueryName, descrip, grupoQueryBusqF, True)
+            createQuery(QueryName, descrip, grupoQueryBusqF, fCompany, True)
             Dim errcode As Integer = 0
             Dim oFormSearch As Object = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oFormattedSearches)
-            Dim ok As Boolean = oFormSearch.GetByKey(getFormSearchIndex(ID_Formulario, idItem, columnID))
+            Dim ok As Boolean = oFormSearch.GetByKey(getIdBusquedaF(ID_Formulario, idItem, columnID))
             ' An existing search is removed and re-added only when forceUpdate is set. Otherwise
             ' it is left as it is.
             If ok And forceUpdate Then
@@ -91,7 +84,7 @@ Partial Public Class FuncionesB1
                 ok = False
             End If
 
-            updateObjeto(oFormSearch)
+            Zq06Mp(oFormSearch)
 
             ' A new object is used so that the added record does not carry over the key or values
             ' of the one just loaded.
@@ -105,7 +98,7 @@ Partial Public Class FuncionesB1
 
                 oFormSearch.Action = SAPbobsCOM.BoFormattedSearchActionEnum.bofsaQuery
 
-                oFormSearch.QueryID = getQueryID(QueryName, getQueryCategory(Me.grupoQueryBusqF))
+                oFormSearch.QueryID = getIdQuery(QueryName, getIdQueryCat(Me.grupoQueryBusqF))
 
                 ' Auto-refresh is set only when both refresh is True and a field to watch is
                 ' given. Otherwise refresh is turned off.
@@ -131,7 +124,7 @@ Partial Public Class FuncionesB1
                     ' caller.
                     fCompany.GetLastError(errcode, descrip)
                 End If
-                updateObjeto(oFormSearch)
+                Zq06Mp(oFormSearch)
             End If
 
             salida = True
@@ -152,7 +145,7 @@ Partial Public Class FuncionesB1
         Dim oLine As Object
         Dim foo As System.Object
 
-        foo = New System.Object()
+        foo = fCompany.GetCompanyService().GetBusinessService(SAPbobsCOM.ServiceTypes.AlertManagementService)
 
         oAlertMngPrams = foo.GetDataInterface(SAPbobsCOM.AlertManagementServiceDataInterfaces.atsdiAlertManagement)
 

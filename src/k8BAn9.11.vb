@@ -7,6 +7,7 @@ Partial Public Class k8BAn9
         Try
 
             Dim nError As Long, sError As String = Nothing
+            mCompany = CreateObject("SAPbobsCOM.Company")
 
             mCompany.Server = server
             mCompany.CompanyDB = companyDB
@@ -51,7 +52,7 @@ Partial Public Class k8BAn9
 
     Public Function Tj63Rc(ByVal fileName As String, Optional ByVal path As String = "") As Object
         Try
-            Dim mCon As New Object
+            Dim mCon As Object = CreateObject("ADODB.Connection")
             mCon.CommandTimeout = 1200 ' 20 Minutos
             Dim mConString As String = ""
             If path = "" Then path = fCompany.ExcelDocsPath
@@ -93,7 +94,9 @@ Partial Public Class k8BAn9
         Try
 
             Dim mcon As Object = Tj63Rc(fileName, path)
-            Dim mCmd As New Object
+            Dim mCmd As Object = CreateObject("ADODB.Command")
+            mCmd.ActiveConnection = mcon
+            mCmd.CommandText = query
 
 
             Return mCmd

@@ -5,8 +5,6 @@ Imports System.Runtime.InteropServices
 
 Partial Public Class k8BAn9
 
-    Private Utilitario As Object : Private ReadOnly BoMessageTime : Private ReadOnly BoStatusBarMessageType
-
 
     Public Sub Dm1s6E(ByVal nombreLayout As String, Optional ByVal actualizarQuery As Boolean = False)
         '=============================================================
@@ -182,7 +180,7 @@ Partial Public Class k8BAn9
         Try
             ' Nothing is done when Bg2c5Z reports the field as present, so calling this again for
             ' the same field has no effect.
-            If Not Bg2c5Z(nombreTabla, nombreCampo) Then
+            If Not checkCampoBD(nombreTabla, nombreCampo) Then
                 Dim campoUsuario As Object
                 campoUsuario =
                     fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)

@@ -39,7 +39,7 @@ Partial Public Class k8BAn9
             If lRs_resultados.EoF = False Then
                 lb_existeCampo = True
             End If
-            liberarObjeto(lRs_resultados)
+            Zq06Mp(lRs_resultados)
 
         Catch ex As Exception
             Utilitario.Util_Log.Escribir_Log("FUN_CreaCampos_checkCampoBD_Catch, Query: " & ls_consulta, "FuncionesB1")
@@ -78,7 +78,7 @@ Partial Public Class k8BAn9
                 lRs_resultados.MoveNext()
             Loop
 
-            liberarObjeto(lRs_resultados)
+            Zq06Mp(lRs_resultados)
             Marshal.ReleaseComObject(lRs_resultados)
             lRs_resultados = Nothing
             GC.Collect()
@@ -230,8 +230,8 @@ Partial Public Class k8BAn9
         Finally
 
             ' Run a standard cleanup and collection.
-            liberarObjeto(lRs_resultados)
-            liberarObjeto(oFieldsMD)
+            Zq06Mp(lRs_resultados)
+            Zq06Mp(oFieldsMD)
 
 
         End Try
@@ -284,7 +284,7 @@ Partial Public Class k8BAn9
 
             Finally
 
-                liberarObjeto(oUserKeysMD)
+                Zq06Mp(oUserKeysMD)
 
             End Try
 
@@ -312,7 +312,7 @@ Partial Public Class k8BAn9
             oUsrQueries.Query = Queryxxx
             ' The category is looked up by group name, so GrupoQueryxxx must name an existing
             ' query category.
-            oUsrQueries.QueryCategory = obtenerIdCategoriaQuery(GrupoQueryxxx)
+            oUsrQueries.QueryCategory = getIdQueryCat(GrupoQueryxxx)
             oUsrQueries.QueryDescription = NombreQueryxxx
 
             lErrCode = oUsrQueries.Add
@@ -321,7 +321,7 @@ Partial Public Class k8BAn9
             End If
 
 
-            liberarObjeto(oUsrQueries)
+            Zq06Mp(oUsrQueries)
 
         Catch ex As Exception
         End Try

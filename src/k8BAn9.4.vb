@@ -187,7 +187,7 @@ Partial Public Class k8BAn9
 
     End Sub
 
-    Public Function z7B2Xg(accountValue As String, fromType As Go8x9D, toType As Go8x9D) As String
+    Public Function z7B2Xg(accountValue As String, fromType As CampoCuenta, toType As CampoCuenta) As String
         z7B2Xg = ""
         Try
             Dim to_vcQry As String = ""
@@ -195,32 +195,32 @@ Partial Public Class k8BAn9
             Dim from_vcCamp As String = ""
             ' If fromType matches no case, the WHERE column stays empty, the query fails, and the
             ' result is "".
-            If fromType = Go8x9D.AcctCode Then
+            If fromType = CampoCuenta.AcctCode Then
                 from_vcCamp = "AcctCode"
             End If
-            If fromType = Go8x9D.AcctName Then
+            If fromType = CampoCuenta.AcctName Then
                 from_vcCamp = "AcctName"
             End If
-            If fromType = Go8x9D.FormatCode Then
+            If fromType = CampoCuenta.FormatCode Then
                 from_vcCamp = "FormatCode"
             End If
-            If fromType = Go8x9D.SegmentedCode Then
+            If fromType = CampoCuenta.SegmentedCode Then
                 ' Dashes are stripped and the value is matched against FormatCode, e.g. "1-100-01"
                 ' is searched as "110001".
                 from_vcCamp = "FormatCode"
                 accountValue = accountValue.Replace("-", "")
             End If
 
-            If toType = Go8x9D.AcctCode Then
+            If toType = CampoCuenta.AcctCode Then
                 to_vcQry = "AcctCode"
             End If
-            If toType = Go8x9D.AcctName Then
+            If toType = CampoCuenta.AcctName Then
                 to_vcQry = "AcctName"
             End If
-            If toType = Go8x9D.FormatCode Then
+            If toType = CampoCuenta.FormatCode Then
                 to_vcQry = "FormatCode"
             End If
-            If toType = Go8x9D.SegmentedCode Then
+            If toType = CampoCuenta.SegmentedCode Then
                 ' Cuenta is built by the query below: segments are joined with "-", and null
                 ' segments are skipped, e.g. segment_0 "1", segment_1 "100", others null gives
                 ' "1-100".

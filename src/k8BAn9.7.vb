@@ -78,13 +78,13 @@ Partial Public Class k8BAn9
     '   Parámetros:
     '       -   sFormulario (string) .......... tipo del formulario (Standard) o
     '                                           "UniqueID" del formulario (Pairing)
-    '       -   eTipo (Rf4d3M) ................ 0 = Standard; 1 = Pairing
+    '       -   eTipo (TipoObjeto) ............ Standard; Usuario = Pairing
     '
     '   Retorno:
     '       -   ningún valor
     '
     '********************************************************************************
-    Public Sub Es96Rf(ByVal sFormulario As String, ByVal eTipo As Rf4d3M)
+    Public Sub Es96Rf(ByVal sFormulario As String, ByVal eTipo As TipoObjeto)
         'Declaración de variables
         Dim nFormularios As Integer
         Dim i As Integer
@@ -95,7 +95,7 @@ Partial Public Class k8BAn9
         nFormularios = CInt(fPappl.Forms.Count)
         aFms = New ArrayList
         For i = 0 To nFormularios - 1
-            If eTipo = Rf4d3M.Standard Then
+            If eTipo = TipoObjeto.Standard Then
                 If fPappl.Forms.Item(i).TypeEx = sFormulario Then
                     ' guardo la instancia del formulario
                     aFms.Add(fPappl.Forms.Item(i).TypeCount)
@@ -116,7 +116,7 @@ Partial Public Class k8BAn9
 
         ' This part has no Try, so a failure in GetFormByTypeAndCount or Close reaches the caller
         ' and leaves the remaining forms open.
-        If eTipo = Rf4d3M.Standard Then
+        If eTipo = TipoObjeto.Standard Then
             For j As Integer = 0 To aFms.Count - 1
                 ' Forms are closed only after the scan because closing one while walking Forms by
                 ' index would shift the remaining indexes and skip forms. Each form is found again
@@ -144,7 +144,7 @@ Partial Public Class k8BAn9
     '
     '   Parámetros:
     '       -   sFormulario (string) ............. nombre del formulario
-    '       -   eTipo (Rf4d3M) ................... 0 = Standard; 1 = Pairing
+    '       -   eTipo (TipoObjeto) ............... Standard; Usuario = Pairing
     '       -   iInstancia (integer, optional) ... instancia, 1 por defecto. Standard
     '
     '   Retorno:
@@ -153,7 +153,7 @@ Partial Public Class k8BAn9
     '
     '********************************************************************************
     Public Function Ej4y0W(ByVal sFormulario As String, _
-                                           ByVal eTipo As Rf4d3M, _
+                                           ByVal eTipo As TipoObjeto, _
                                            Optional ByVal iInstancia As Integer = 1) As Boolean
         'Declaración de variables
         Dim nFormularios As Integer
@@ -162,7 +162,7 @@ Partial Public Class k8BAn9
         nFormularios = fPappl.Forms.Count()
 
         For i = 0 To nFormularios - 1
-            If eTipo = Rf4d3M.Standard Then
+            If eTipo = TipoObjeto.Standard Then
                 If fPappl.Forms.Item(i).TypeEx = sFormulario Then
                     ' In Standard mode both the type and the instance number must match, so other
                     ' open copies of the same type return False.

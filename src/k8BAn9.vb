@@ -23,15 +23,10 @@ Partial Public Class k8BAn9
     Public NombreAddon As String = ""
 #End Region
 
-#Region "Declaracion de Constantes"
-    'Enumeraciones
-    ReadOnly BoUTBTableType As Object
-    ReadOnly BoDataServerTypes As Object
-    'Propiedades
-    Public Property BoFieldTypes As Object
-    Public Property SAPbouiCOM As Object
-    Public Property SAPbobsCOM As Object
-#End Region
+    Public Sub New(ByVal company As Object, ByVal application As Object)
+        fCompany = company
+        fPappl = application
+    End Sub
 
 #Region "Dispose objetos"
     Public Sub Zq06Mp(objeto As Object)
@@ -54,7 +49,7 @@ Partial Public Class k8BAn9
         Dim resultado As Boolean = False
         Try
             'Validamos inexistencia de la tabla para crearla
-            If Not Bg2c5Z("@SS_SETUP", "SS_VERS") Then
+            If Not checkCampoBD("@SS_SETUP", "SS_VERS") Then
                 s4J6Lx("SS_SETUP", "Setup de AddOn's de WELREVEX", BoUTBTableType.bott_NoObject) ' Creamos la tabla de setup si no existe
             Else
                 ' Recuperar la versión actual si ya esta instalado
@@ -100,7 +95,7 @@ Partial Public Class k8BAn9
 
     Public Sub b1DFy2()
         Try
-            If Not Bg2c5Z("@SS_SETUP", "SS_VERS") Then
+            If Not checkCampoBD("@SS_SETUP", "SS_VERS") Then
                 s4J6Lx("SS_SETUP", "Setup de AddOn's de EvtaRen", BoUTBTableType.bott_NoObject) ' Creamos la tabla de setup si no existe
             End If
         Catch ex As Exception

@@ -1,0 +1,32 @@
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+' The start as Sub Main joins it: the client on a fresh company file, its company, and the functions class.
+Public Class Arranque
+    Public ReadOnly Archivo As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"), "empresa.db")
+    Public ReadOnly Aplicacion As SAPbouiCOM.Application
+    Public ReadOnly Compania As SAPbobsCOM.Company
+    Public ReadOnly Funciones As k8BAn9
+
+    Public Sub New()
+        Directory.CreateDirectory(Path.GetDirectoryName(Archivo))
+        Dim guiApi As Object = CreateObject("SAPbouiCOM.SboGuiApi")
+        guiApi.Connect(Archivo)
+        Aplicacion = guiApi.GetApplication()
+        Compania = Aplicacion.Company.GetDICompany()
+        Funciones = New k8BAn9(Compania, Aplicacion)
+    End Sub
+
+    ' Puts rows into the company file, with the values as parameters.
+    Public Sub Sembrar(ByVal sql As String, ByVal ParamArray valores() As Object)
+        Using conexion As New SqliteConnection("Data Source=" & Archivo)
+            conexion.Open()
+            Using comando As SqliteCommand = conexion.CreateCommand()
+                comando.CommandText = sql
+                For i As Integer = 0 To valores.Length - 1
+                    comando.Parameters.AddWithValue("@p" & i, valores(i))
+                Next
+                comando.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+End Class
