@@ -16,17 +16,17 @@ Public Class Arranque
         Funciones = New k8BAn9(Compania, Aplicacion)
     End Sub
 
-    ' Puts rows into the company file, with the values as parameters.
-    Public Sub Sembrar(ByVal sql As String, ByVal ParamArray valores() As Object)
+    ' Runs SQL of the test's own on the company file, with the values as parameters; the first value read.
+    Public Function Sql(ByVal texto As String, ByVal ParamArray valores() As Object) As Object
         Using conexion As New SqliteConnection("Data Source=" & Archivo)
             conexion.Open()
             Using comando As SqliteCommand = conexion.CreateCommand()
-                comando.CommandText = sql
+                comando.CommandText = texto
                 For i As Integer = 0 To valores.Length - 1
                     comando.Parameters.AddWithValue("@p" & i, valores(i))
                 Next
-                comando.ExecuteNonQuery()
+                Return comando.ExecuteScalar()
             End Using
         End Using
-    End Sub
+    End Function
 End Class
