@@ -1,0 +1,84 @@
+' Jobs J13-J17, J26, J28: queries, lookups, dates, another company and the log.
+Public Class ConsultasTests
+    Implements IClassFixture(Of Arranque)
+    Private ReadOnly A As Arranque, F As k8BAn9
+
+    Public Sub New(ByVal arranque As Arranque)
+        A = arranque
+        F = arranque.Funciones
+    End Sub
+
+    <Fact>
+    Public Sub J13_RecordsetsAndValuesOnThisOrAnotherCompany()
+        Assert.Equal(2, F.i9ERs8("SELECT 1 UNION ALL SELECT 2").RecordCount)
+        Assert.Equal(3, F.Ls4m1J("SELECT 1 UNION ALL SELECT 2 UNION ALL SELECT 3", A.Compania).RecordCount)
+        Assert.Equal("2", F.g2L6Yc("SELECT 2 AS M", "M", A.Compania))
+        Assert.Equal("def", F.g2L6Yc("SELECT NULL AS M", "M", A.Compania, "def"))
+        Assert.Equal("def", F.g2L6Yc("SELECT M FROM nada", "M", A.Compania, "def"))
+    End Sub
+
+    <Fact>
+    Public Sub J14_DocEntryForEachKindOfDocument()
+        A.Sql("INSERT INTO OINV (DocEntry, DocNum, DocSubType, IsIns) VALUES (1, 100, @p0, @p1), (2, 100, @p0, @p2), (3, 100, @p3, @p1)", "--", "N", "Y", "DN")
+        A.Sql("INSERT INTO OQUT (DocEntry, DocNum) VALUES (4, 100)")
+        A.Sql("INSERT INTO ORIN (DocEntry, DocNum) VALUES (5, 100)")
+        A.Sql("INSERT INTO ODRF (DocEntry, DocNum, ObjType) VALUES (6, 100, @p0), (7, 100, @p1)", "13", "17")
+        Assert.Equal(1, F.getDocEntry("100", k8BAn9.TipoDocumento.FacturaInmediata, Nothing))
+        Assert.Equal(2, F.getDocEntry("100", k8BAn9.TipoDocumento.FacturaReserva, Nothing))
+        Assert.Equal(3, F.getDocEntry("100", k8BAn9.TipoDocumento.NotaDebito, Nothing))
+        Assert.Equal(4, F.getDocEntry("100", k8BAn9.TipoDocumento.Cotizacion, Nothing))
+        Assert.Equal(5, F.getDocEntry("100", k8BAn9.TipoDocumento.NotaCredito, Nothing))
+        Assert.Equal(7, F.getDocEntry("100", k8BAn9.TipoDocumento.DocumentoPreliminar, 17))
+        Assert.Equal(-1, F.getDocEntry("999", k8BAn9.TipoDocumento.Cotizacion, Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub J15_BankAbsEntryByCode()
+        A.Sql("INSERT INTO ODSC (AbsEntry, BankCode) VALUES (7, @p0)", "BCO'7")
+        Assert.Equal(7, F.f1C9Zb("BCO'7"))
+        Assert.Equal(-1, F.f1C9Zb("NADA"))
+    End Sub
+
+    <Fact>
+    Public Sub J16_AccountBetweenCodeNameFormatAndSegmented()
+        A.Sql("INSERT INTO OACT (AcctCode, AcctName, FormatCode, Segment_0, Segment_1, Segment_2) VALUES (@p0, @p1, @p2, @p3, @p4, @p5)", "_SYS01", "Caja", "110001", "1", "100", "01")
+        Assert.Equal("Caja", F.z7B2Xg("_SYS01", k8BAn9.CampoCuenta.AcctCode, k8BAn9.CampoCuenta.AcctName))
+        Assert.Equal("110001", F.z7B2Xg("Caja", k8BAn9.CampoCuenta.AcctName, k8BAn9.CampoCuenta.FormatCode))
+        Assert.Equal("_SYS01", F.z7B2Xg("110001", k8BAn9.CampoCuenta.FormatCode, k8BAn9.CampoCuenta.AcctCode))
+        Assert.Equal("_SYS01", F.z7B2Xg("1-100-01", k8BAn9.CampoCuenta.SegmentedCode, k8BAn9.CampoCuenta.AcctCode))
+        Assert.Equal("", F.z7B2Xg("999", k8BAn9.CampoCuenta.AcctCode, k8BAn9.CampoCuenta.AcctName))
+    End Sub
+
+    <Fact>
+    Public Sub J17_DatesThroughTheCompanyAndOdbcLiteral()
+        Dim fecha As Date, texto As String = Nothing
+        F.StringToDate("20120101", fecha)
+        Assert.Equal(New Date(2012, 1, 1), fecha)
+        F.DateToString(New Date(2024, 3, 5), texto)
+        Assert.Equal("20240305", texto)
+        Assert.Equal("{d'2024-03-05'}", k8BAn9.c3E4Zs(New Date(2024, 3, 5)))
+    End Sub
+
+    <Fact>
+    Public Sub J26_AnotherCompanyConnectedQueriedAndDisconnected()
+        Dim carpeta As String = Path.GetDirectoryName(A.Archivo)
+        Dim otra As Object = F.z6M5Fi(carpeta, "otra", "manager", "clave", Nothing, "", "", 0, "")
+        Assert.IsType(Of SAPbobsCOM.Company)(otra)
+        Assert.True(File.Exists(Path.Combine(carpeta, "otra.db")))
+        Assert.Equal("0", F.g2L6Yc("SELECT COUNT(*) AS N FROM OUTB", "N", otra))
+        F.Yj1c9H(otra)
+        Assert.Equal("def", F.g2L6Yc("SELECT COUNT(*) AS N FROM OUTB", "N", otra, "def"))
+        Assert.IsType(Of String)(F.z6M5Fi(carpeta, "", "manager", "clave", Nothing, "", "", 0, ""))
+    End Sub
+
+    <Fact>
+    Public Sub J28_LinesAppendedToLogFiles()
+        Dim carpeta As String = Path.GetDirectoryName(A.Archivo)
+        Assert.True(F.t4NXw5("uno" & vbLf, "prueba", carpeta))
+        Assert.True(F.t4NXw5("dos" & vbLf, "prueba", carpeta))
+        Assert.Matches("^.+, uno\n.+, dos\n$", File.ReadAllText(Path.Combine(carpeta, "prueba.txt")))
+        F.t4NXw5("tres", "prueba")
+        Utilitario.Util_Log.Escribir_Log("cuatro", "prueba")
+        Assert.Matches(", tres[^\n]+, cuatro\n$", File.ReadAllText(Path.Combine("Logs", "prueba.txt")))
+    End Sub
+End Class
