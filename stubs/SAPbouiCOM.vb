@@ -269,8 +269,9 @@ Namespace SAPbouiCOM
             End Get
         End Property
 
-        ' A menu anywhere below this one.
+        ' A menu by its position here, or by its id anywhere below this one.
         Public Function Item(ByVal uid As Object) As MenuItem
+            If Not TypeOf uid Is String Then Return List(CInt(uid))
             Dim found As MenuItem = Find(CStr(uid))
             If found Is Nothing Then Throw New ArgumentException("No menu " & CStr(uid))
             Return found
