@@ -1,4 +1,4 @@
-' Jobs J13-J17, J26, J28: queries, lookups, dates, another company and the log.
+' Jobs J13-J17, J26-J28: queries, lookups, dates, another company, Excel workbooks and the log.
 Public Class ConsultasTests
     Implements IClassFixture(Of Arranque)
     Private ReadOnly A As Arranque, F As k8BAn9
@@ -69,6 +69,19 @@ Public Class ConsultasTests
         F.Yj1c9H(otra)
         Assert.Equal("def", F.g2L6Yc("SELECT COUNT(*) AS N FROM OUTB", "N", otra, "def"))
         Assert.IsType(Of String)(F.z6M5Fi(carpeta, "", "manager", "clave", Nothing, "", "", 0, ""))
+    End Sub
+
+    <Fact>
+    Public Sub J27_WorkbookOpenedAndQueriedThroughAPreparedCommand()
+        A.Compania.ExcelDocsPath = AppContext.BaseDirectory
+        Dim filas As Object = F.r1KLx3("SELECT Codigo, Nombre FROM [Hoja1$] WHERE Cantidad + 0 = 10 ORDER BY Codigo", "libro.xlsx").Execute()
+        Dim leidas As New List(Of String)
+        Do Until filas.EOF
+            leidas.Add(filas.Fields.Item("Codigo").Value & "|" & filas.Fields.Item(1).Value)
+            filas.MoveNext()
+        Loop
+        Assert.Equal({"A1|Tornillo", "A3|Arandela"}, leidas)
+        Assert.Null(F.Tj63Rc("nada.xlsx", AppContext.BaseDirectory))
     End Sub
 
     <Fact>
