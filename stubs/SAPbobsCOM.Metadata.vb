@@ -5,12 +5,8 @@
 Namespace SAPbobsCOM
 
     Public Class UserTablesMD
-        Private ReadOnly Company As Company
+        Inherits CompanyObject
         Public TableName As String, TableDescription As String, TableType As BoUTBTableType
-
-        Friend Sub New(ByVal company As Company)
-            Me.Company = company
-        End Sub
 
         Public Function GetByKey(ByVal name As String) As Boolean
             Dim rs As Recordset = Company.Rows("SELECT Descr, ObjectType FROM OUTB WHERE TableName = @p0", name)
@@ -30,15 +26,11 @@ Namespace SAPbobsCOM
     End Class
 
     Public Class UserFieldsMD
-        Private ReadOnly Company As Company
+        Inherits CompanyObject
         Private FieldID As Integer = -1
         Public TableName As String, Name As String, Description As String, Type As BoFieldTypes, SubType As BoFldSubTypes
         Public LinkedTable As String = "", LinkedUDO As String = "", DefaultValue As String = "", Mandatory As BoYesNoEnum
         Public ReadOnly ValidValues As New Lines
-
-        Friend Sub New(ByVal company As Company)
-            Me.Company = company
-        End Sub
 
         Public Function GetByKey(ByVal table As String, ByVal id As Integer) As Boolean
             Dim rs As Recordset = Company.Rows("SELECT AliasID, Descr, TypeID, EditType, Dflt, Mandatory, RTable, RelUDO FROM CUFD WHERE TableID = @p0 AND FieldID = @p1", table, id)
@@ -78,13 +70,9 @@ Namespace SAPbobsCOM
     End Class
 
     Public Class UserKeysMD
-        Private ReadOnly Company As Company
+        Inherits CompanyObject
         Public KeyName As String, TableName As String, Unique As BoYesNoEnum
         Public ReadOnly Elements As New Lines
-
-        Friend Sub New(ByVal company As Company)
-            Me.Company = company
-        End Sub
 
         Public Function Add() As Integer
             Dim columns As IEnumerable(Of String) = Elements.Stored.Select(Function(line) Company.Quote("U_" & line(0)))
@@ -149,27 +137,19 @@ Namespace SAPbobsCOM
     End Class
 
     Public Class UserTables
-        Private ReadOnly Company As Company
-
-        Friend Sub New(ByVal company As Company)
-            Me.Company = company
-        End Sub
+        Inherits CompanyObject
 
         Public Function Item(ByVal name As String) As UserTable
-            Return New UserTable(Company, name)
+            Return New UserTable With {.Company = Company, .Table = Company.Quote("@" & name)}
         End Function
     End Class
 
     ' A row of the user table: Code, Name and the user fields set through UserFields.Fields.Item(name).Value.
     Public Class UserTable
-        Private ReadOnly Company As Company, Table As String
+        Inherits CompanyObject
+        Friend Table As String
         Public Code As Object, Name As Object
         Public ReadOnly UserFields As New UserFields
-
-        Friend Sub New(ByVal company As Company, ByVal name As String)
-            Me.Company = company
-            Table = Company.Quote("@" & name)
-        End Sub
 
         Public Function GetByKey(ByVal key As Object) As Boolean
             Return Not Company.Rows("SELECT Code FROM " & Table & " WHERE Code = @p0", CStr(key)).EoF

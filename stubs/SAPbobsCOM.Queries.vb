@@ -3,13 +3,9 @@
 Namespace SAPbobsCOM
 
     Public Class UserQueries
-        Private ReadOnly Company As Company
+        Inherits CompanyObject
         Private Key As Integer = -1
         Public Query As String, QueryDescription As String, QueryCategory As Integer = -1
-
-        Friend Sub New(ByVal company As Company)
-            Me.Company = company
-        End Sub
 
         Public Function GetByKey(ByVal internalKey As Integer, ByVal category As Integer) As Boolean
             Dim rs As Recordset = Company.Rows("SELECT QName, QString FROM OUQR WHERE IntrnalKey = @p0 AND QCategory = @p1", internalKey, category)
@@ -28,12 +24,8 @@ Namespace SAPbobsCOM
     End Class
 
     Public Class QueryCategories
-        Private ReadOnly Company As Company
+        Inherits CompanyObject
         Public Name As String, Permissions As String
-
-        Friend Sub New(ByVal company As Company)
-            Me.Company = company
-        End Sub
 
         Public Function Add() As Integer
             Return Company.Run(Sub() Company.Execute("INSERT INTO OQCN (CatName, PermMask) VALUES (@p0, @p1)", Name, Permissions))
@@ -41,14 +33,10 @@ Namespace SAPbobsCOM
     End Class
 
     Public Class FormattedSearches
-        Private ReadOnly Company As Company
+        Inherits CompanyObject
         Private Index As Integer = -1
         Public FormID As String, ItemID As String, ColumnID As String = "-1", FieldID As String = "", QueryID As Integer
         Public Action As BoFormattedSearchActionEnum, Refresh As BoYesNoEnum, ByField As BoYesNoEnum, ForceRefresh As BoYesNoEnum
-
-        Friend Sub New(ByVal company As Company)
-            Me.Company = company
-        End Sub
 
         Public Function GetByKey(ByVal key As Integer) As Boolean
             If Company.Rows("SELECT IndexID FROM CSHS WHERE IndexID = @p0", key).EoF Then Return False
@@ -67,12 +55,8 @@ Namespace SAPbobsCOM
     End Class
 
     Public Class DynamicSystemStrings
-        Private ReadOnly Company As Company
+        Inherits CompanyObject
         Public FormID As String, ItemID As String, ColumnID As String, ItemString As String, IsBold As BoYesNoEnum, IsItalics As BoYesNoEnum
-
-        Friend Sub New(ByVal company As Company)
-            Me.Company = company
-        End Sub
 
         Public Function GetByKey(ByVal form As String, ByVal item As String, ByVal column As String) As Boolean
             If Company.Rows("SELECT ItemString FROM DynamicStrings WHERE FormID = @p0 AND ItemID = @p1 AND ColumnID = @p2", form, item, column).EoF Then Return False

@@ -4,24 +4,16 @@
 Namespace SAPbobsCOM
 
     Public Class CompanyService
-        Private ReadOnly Company As Company
-
-        Friend Sub New(ByVal company As Company)
-            Me.Company = company
-        End Sub
+        Inherits CompanyObject
 
         Public Function GetBusinessService(ByVal type As ServiceTypes) As Object
-            If type = ServiceTypes.ReportLayoutsService Then Return New ReportLayoutsService(Company)
-            Return New AlertManagementService(Company)
+            If type = ServiceTypes.ReportLayoutsService Then Return New ReportLayoutsService With {.Company = Company}
+            Return New AlertManagementService With {.Company = Company}
         End Function
     End Class
 
     Public Class ReportLayoutsService
-        Private ReadOnly Company As Company
-
-        Friend Sub New(ByVal company As Company)
-            Me.Company = company
-        End Sub
+        Inherits CompanyObject
 
         Public Function GetDataInterface(ByVal type As ReportLayoutsServiceDataInterfaces) As ReportLayoutParams
             Return New ReportLayoutParams()
@@ -57,11 +49,7 @@ Namespace SAPbobsCOM
     End Class
 
     Public Class AlertManagementService
-        Private ReadOnly Company As Company
-
-        Friend Sub New(ByVal company As Company)
-            Me.Company = company
-        End Sub
+        Inherits CompanyObject
 
         Public Function GetDataInterface(ByVal type As AlertManagementServiceDataInterfaces) As AlertManagement
             Return New AlertManagement()

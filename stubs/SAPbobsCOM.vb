@@ -39,27 +39,30 @@ Namespace SAPbobsCOM
         End Function
 
         Public Function GetBusinessObject(ByVal type As BoObjectTypes) As Object
+            Dim made As CompanyObject
             Select Case type
                 Case BoObjectTypes.BoRecordset : Return New Recordset(Connection)
                 Case BoObjectTypes.BoBridge : Return New SBObob()
-                Case BoObjectTypes.oUserTables : Return New UserTablesMD(Me)
-                Case BoObjectTypes.oUserFields : Return New UserFieldsMD(Me)
-                Case BoObjectTypes.oUserKeys : Return New UserKeysMD(Me)
-                Case BoObjectTypes.oUserQueries : Return New UserQueries(Me)
-                Case BoObjectTypes.oQueryCategories : Return New QueryCategories(Me)
-                Case BoObjectTypes.oFormattedSearches : Return New FormattedSearches(Me)
-                Case Else : Return New DynamicSystemStrings(Me)
+                Case BoObjectTypes.oUserTables : made = New UserTablesMD()
+                Case BoObjectTypes.oUserFields : made = New UserFieldsMD()
+                Case BoObjectTypes.oUserKeys : made = New UserKeysMD()
+                Case BoObjectTypes.oUserQueries : made = New UserQueries()
+                Case BoObjectTypes.oQueryCategories : made = New QueryCategories()
+                Case BoObjectTypes.oFormattedSearches : made = New FormattedSearches()
+                Case Else : made = New DynamicSystemStrings()
             End Select
+            made.Company = Me
+            Return made
         End Function
 
         Public ReadOnly Property UserTables As UserTables
             Get
-                Return New UserTables(Me)
+                Return New UserTables With {.Company = Me}
             End Get
         End Property
 
         Public Function GetCompanyService() As CompanyService
-            Return New CompanyService(Me)
+            Return New CompanyService With {.Company = Me}
         End Function
 
         ' Runs one change; its error code and text are kept for GetLastError (0 and "" on success).
@@ -97,6 +100,11 @@ Namespace SAPbobsCOM
         Friend Shared Function Quote(ByVal name As String) As String
             Return """" & name.Replace("""", """""") & """"
         End Function
+    End Class
+
+    ' What the company hands out works on that company.
+    Public MustInherit Class CompanyObject
+        Friend Company As Company
     End Class
 
     ' A query's rows, read whole. SQLite runs the SQL as it is, but for T-SQL's "SELECT TOP n", run as LIMIT n.

@@ -30,3 +30,14 @@ Public Class Arranque
         End Using
     End Function
 End Class
+
+' A test class with a start of its own: the fixture and its functions class.
+Public MustInherit Class ConArranque
+    Implements IClassFixture(Of Arranque)
+    Protected ReadOnly A As Arranque, F As k8BAn9
+
+    Protected Sub New(ByVal arranque As Arranque)
+        A = arranque
+        F = arranque.Funciones
+    End Sub
+End Class

@@ -1,11 +1,9 @@
 ' Jobs J18-J22, J24, J25: the client's forms, items, grids, combos, menus and messages.
 Public Class ClienteTests
-    Implements IClassFixture(Of Arranque)
-    Private ReadOnly A As Arranque, F As k8BAn9
+    Inherits ConArranque
 
     Public Sub New(ByVal arranque As Arranque)
-        A = arranque
-        F = arranque.Funciones
+        MyBase.New(arranque)
     End Sub
 
     ' Loads the tests' form into the client under another id and type, as the client would.

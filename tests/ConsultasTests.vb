@@ -1,11 +1,9 @@
 ' Jobs J13-J17, J26-J28: queries, lookups, dates, another company, Excel workbooks and the log.
 Public Class ConsultasTests
-    Implements IClassFixture(Of Arranque)
-    Private ReadOnly A As Arranque, F As k8BAn9
+    Inherits ConArranque
 
     Public Sub New(ByVal arranque As Arranque)
-        A = arranque
-        F = arranque.Funciones
+        MyBase.New(arranque)
     End Sub
 
     <Fact>

@@ -1,11 +1,9 @@
 ' Jobs J2-J8 and J29: the company's structure.
 Public Class EstructuraTests
-    Implements IClassFixture(Of Arranque)
-    Private ReadOnly A As Arranque, F As k8BAn9
+    Inherits ConArranque
 
     Public Sub New(ByVal arranque As Arranque)
-        A = arranque
-        F = arranque.Funciones
+        MyBase.New(arranque)
     End Sub
 
     Private Sub Campos(ByVal tabla As String, ByVal ParamArray nombres() As String)

@@ -1,11 +1,9 @@
 ' Jobs J9-J12, J23: saved queries, formatted searches, alerts, report layouts and item texts.
 Public Class GuardadasTests
-    Implements IClassFixture(Of Arranque)
-    Private ReadOnly A As Arranque, F As k8BAn9
+    Inherits ConArranque
 
     Public Sub New(ByVal arranque As Arranque)
-        A = arranque
-        F = arranque.Funciones
+        MyBase.New(arranque)
     End Sub
 
     <Fact>

@@ -1,9 +1,8 @@
 Public Class InicioTests
-    Implements IClassFixture(Of Arranque)
-    Private ReadOnly A As Arranque
+    Inherits ConArranque
 
     Public Sub New(ByVal arranque As Arranque)
-        A = arranque
+        MyBase.New(arranque)
     End Sub
 
     <Fact>
@@ -23,9 +22,9 @@ Public Class InicioTests
 
     <Fact>
     Public Sub J13_QueryValuesByNameAndIndexWithDefaults()
-        Assert.Equal("7", A.Funciones.a9ADf4("SELECT 7 AS Siete", "Siete"))
-        Assert.Equal("2", A.Funciones.o3YSm6("SELECT 1, 2", 1))
-        Assert.Equal("def", A.Funciones.a9ADf4("SELECT FROM nada", "x", "def"))
-        Assert.Equal("def", A.Funciones.o3YSm6("SELECT NULL", 0, "def"))
+        Assert.Equal("7", F.a9ADf4("SELECT 7 AS Siete", "Siete"))
+        Assert.Equal("2", F.o3YSm6("SELECT 1, 2", 1))
+        Assert.Equal("def", F.a9ADf4("SELECT FROM nada", "x", "def"))
+        Assert.Equal("def", F.o3YSm6("SELECT NULL", 0, "def"))
     End Sub
 End Class
