@@ -178,7 +178,7 @@ Partial Public Class k8BAn9
         '' =============================================================
 
         Try
-            ' Nothing is done when Bg2c5Z reports the field as present, so calling this again for
+            ' Nothing is done when checkCampoBD reports the field as present, so calling this again for
             ' the same field has no effect.
             If Not checkCampoBD(nombreTabla, nombreCampo) Then
                 Dim campoUsuario As Object
