@@ -287,7 +287,11 @@ Namespace SAPbouiCOM
                 Dim inner As MenuItem = menu.SubMenus.Find(uid)
                 If inner IsNot Nothing Then Return inner
             Next
-            Return Nothing
+            ' The client lists each user table of its company, in the order they were made, as 51201, 51202, …
+            Dim number As Integer
+            If Me IsNot App.Menus OrElse Not Integer.TryParse(uid, number) OrElse number < 51201 Then Return Nothing
+            Dim rs As SAPbobsCOM.Recordset = App.Company.GetDICompany().Rows("SELECT TableName || ' - ' || Descr FROM OUTB ORDER BY rowid LIMIT 1 OFFSET @p0", number - 51201)
+            Return If(rs.EoF, Nothing, New MenuItem(App) With {.UID = uid, .String = CStr(rs.Data(0)(0)), .Type = BoMenuType.mt_STRING})
         End Function
 
         Public Sub Remove(ByVal menu As MenuItem)

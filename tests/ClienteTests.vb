@@ -129,9 +129,13 @@ Public Class ClienteTests
         Assert.True(menus.Item("MISUBSUB").SubMenus.Exists("MIOPC1"))
         F.p6HGj5("MIOPC1")
         Assert.False(menus.Exists("MIOPC1"))
-        menus.Item("43520").SubMenus.Add("51201", "SS_SETUP - Setup", BoMenuType.mt_STRING, 0)
-        F.Ny56Xs("SS_SETUP")
-        Assert.Equal("51201", A.Aplicacion.ActivatedMenu)
+        F.s4J6Lx("BAR_RUTAS", "Rutas de reparto", SAPbobsCOM.BoUTBTableType.bott_NoObject)
+        F.s4J6Lx("BAR_ZONAS", "Zonas de reparto", SAPbobsCOM.BoUTBTableType.bott_NoObject)
+        F.Ny56Xs("BAR_ZONAS")
+        Assert.Equal("51202|BAR_ZONAS - Zonas de reparto", A.Aplicacion.ActivatedMenu & "|" & menus.Item("51202").String)
+        A.Aplicacion.ActivatedMenu = Nothing
+        F.Ny56Xs("BAR_NADA")
+        Assert.Null(A.Aplicacion.ActivatedMenu)
     End Sub
 
     <Fact>
