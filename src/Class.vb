@@ -108,6 +108,7 @@ Partial Public Class k8BAn9
 
             System.GC.Collect()
         Catch ex As Exception
+            Utilitario.Util_Log.Escribir_Log("VincularCampo , Error: " & ex.Message.ToString(), "FuncionesB1")
         Finally
             Zq06Mp(oAux)
             Zq06Mp(oUserFields)

@@ -24,6 +24,7 @@ Partial Public Class k8BAn9
             If fBuscar.EoF = False Then
                 nValor = fBuscar.Fields.Item("Id").Value
             End If
+            Zq06Mp(fBuscar)
 
             Return nValor
 
@@ -50,6 +51,7 @@ Partial Public Class k8BAn9
             If fBuscar.EoF = False Then
                 nValor = fBuscar.Fields.Item("Id").Value
             End If
+            Zq06Mp(fBuscar)
 
             Return nValor
 
@@ -73,6 +75,7 @@ Partial Public Class k8BAn9
             If fBuscar.EoF = False Then
                 nValor = fBuscar.Fields.Item("Id").Value
             End If
+            Zq06Mp(fBuscar)
 
             Return nValor
         Catch ex As Exception
@@ -98,6 +101,7 @@ Partial Public Class k8BAn9
             If fBuscar.EoF = False Then
                 nValor = fBuscar.Fields.Item("Id").Value
             End If
+            Zq06Mp(fBuscar)
 
             Return nValor
         Catch ex As Exception
@@ -171,6 +175,7 @@ Partial Public Class k8BAn9
             If oRec.EoF = False Then
                 valor = oRec.Fields.Item("DocEntry").Value
             End If
+            Zq06Mp(oRec)
         Catch e As Exception
             valor = -1
         End Try

@@ -20,12 +20,13 @@ Partial Public Class k8BAn9
 
             If ErrCode <> 0 Then
                 TipoFila.GetLastError(ErrCode, err)
+                Utilitario.Util_Log.Escribir_Log("createQuery , Error: " & err, "FuncionesB1")
             End If
 
             ' This runs whether or not Add returned an error code.
             Zq06Mp(oItem)
         Catch ex As Exception
-
+            Utilitario.Util_Log.Escribir_Log("createQuery , Error: " & ex.Message.ToString(), "FuncionesB1")
         End Try
 
     End Sub
@@ -43,7 +44,7 @@ Partial Public Class k8BAn9
                 Zq06Mp(Category)
             End If
         Catch ex As Exception
-
+            Utilitario.Util_Log.Escribir_Log("createQueryCategory , Error: " & ex.Message.ToString(), "FuncionesB1")
         End Try
     End Sub
 
@@ -62,7 +63,7 @@ Partial Public Class k8BAn9
                 Zq06Mp(Category)
             End If
         Catch ex As Exception
-
+            Utilitario.Util_Log.Escribir_Log("createQueryCategory , Error: " & ex.Message.ToString(), "FuncionesB1")
         End Try
     End Sub
 

@@ -52,6 +52,7 @@ Partial Public Class k8BAn9
 
             End If
 
+            Zq06Mp(rset)
             rset = Nothing
 
             Marshal.ReleaseComObject(SDMClientService)
@@ -72,7 +73,7 @@ Partial Public Class k8BAn9
             End If
 
         Catch ex As Exception
-
+            Utilitario.Util_Log.Escribir_Log("Dm1s6E , Layout: " & nombreLayout & " - Error: " & ex.Message.ToString(), "FuncionesB1")
         End Try
 
 
@@ -109,9 +110,13 @@ Partial Public Class k8BAn9
 
             strLayout.ToXMLFile(rutaArchivo)
 
+            Zq06Mp(strLayout)
+            Zq06Mp(LayoutParams)
+            Zq06Mp(DataInterface)
+            Zq06Mp(SDMClientService)
 
         Catch ex As Exception
-
+            Utilitario.Util_Log.Escribir_Log("i8Q1Nf , Layout: " & codigoLayout & " - Error: " & ex.Message.ToString(), "FuncionesB1")
         End Try
 
 

@@ -30,6 +30,7 @@ Partial Public Class k8BAn9
             Else
                 lRetCode = -1
             End If
+            Zq06Mp(oRecordSet)
 
         Catch ex As Exception
             lRetCode = -1
@@ -62,6 +63,7 @@ Partial Public Class k8BAn9
             Else
                 lRetCode = -1
             End If
+            Zq06Mp(oRecordSet)
         Catch ex As Exception
             ' The failing query text is logged with the message.
             Utilitario.Util_Log.Escribir_Log("getIdUserField , Error: " & ex.Message.ToString & " Qry: " & lsqlstr, "FuncionesB1")

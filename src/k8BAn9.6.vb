@@ -56,7 +56,7 @@ Partial Public Class k8BAn9
 
             surface.Refresh()
         Catch ex As Exception
-
+            Return Nothing
         Finally
             ' Redraw resumes even when a step fails.
             surface.Freeze(False)

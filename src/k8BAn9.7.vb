@@ -293,6 +293,8 @@ Partial Public Class k8BAn9
             ' Any exception, including one thrown while getting the business object, is reported
             ' only as False.
             Hj9k4L = False
+        Finally
+            Zq06Mp(oC)
         End Try
     End Function
 

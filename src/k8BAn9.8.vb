@@ -53,6 +53,7 @@ Partial Public Class k8BAn9
                 fPappl.Menus.Item("43520").SubMenus.Item(menuUid).Image = imageFile
             End If
         Catch ex As Exception
+            Utilitario.Util_Log.Escribir_Log("Fz1m4T , Menu: " & menuUid & " - Error: " & ex.Message.ToString(), "FuncionesB1")
         End Try
     End Sub
 

@@ -5,8 +5,8 @@ Imports System.Security.Permissions
 
 Partial Public Class k8BAn9
     ''' <summary>
-    ''' If Item throws, for example on a missing parent id, the Catch ends the call silently and no
-    ''' entry is added. A position of -1 means append.
+    ''' If Item throws, for example on a missing parent id, the Catch logs the error and no entry is
+    ''' added. A position of -1 means append.
     ''' </summary>
     Public Sub k0R7Lg(ByVal menuUid As String, ByVal caption As String, ByVal mainMenu As String, Optional ByVal subMenu1 As String = "", Optional ByVal subMenu2 As String = "", Optional ByVal subMenu3 As String = "", Optional ByVal position As Integer = -1)
         Try
@@ -49,7 +49,7 @@ Partial Public Class k8BAn9
                 fPappl.Menus.Item(mainMenu).SubMenus.Add(menuUid, caption, SAPbouiCOM.BoMenuType.mt_STRING, position)
             End If
         Catch ex As Exception
-
+            Utilitario.Util_Log.Escribir_Log("k0R7Lg , Menu: " & menuUid & " - Error: " & ex.Message.ToString(), "FuncionesB1")
         End Try
 
     End Sub

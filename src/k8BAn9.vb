@@ -175,7 +175,7 @@ Partial Public Class k8BAn9
                 fPappl.StatusBar.SetText(ex.Message, SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Warning)
             End If
             ' On a load failure, any partly created form with this ID is closed.
-            fPappl.Forms.Item(nombreFormulario).Close()
+            If Ej4y0W(nombreFormulario, TipoObjeto.Usuario) Then fPappl.Forms.Item(nombreFormulario).Close()
         End Try
     End Sub
 

@@ -29,6 +29,8 @@ Public Class ClienteTests
         Assert.Equal("PRUEBA", F.s8L3Az(uid, cuenta))
         Assert.Equal("PRUEBA2|2", uid & "|" & cuenta)
         F.p6K7Nc("PRUEBA2", True)
+        F.p6K7Nc("PRUEBA2", True)
+        F.p6K7Nc("NOHAY")
         Assert.Equal(1, F.Dm13Fo("PRUEBA"))
     End Sub
 

@@ -75,6 +75,11 @@ Public Class GuardadasTests
         F.Dm1s6E("Factura")
         F.Dm1s6E("Recibo")
         Assert.Equal("LAY1|Factura|SELECT 1,LAY9|Recibo|SELECT 1", A.Sql("SELECT group_concat(DocCode || '|' || DocName || '|' || QString) FROM (SELECT * FROM RDOC ORDER BY DocCode)"))
+        F.i8Q1Nf("NADA")
+        F.Dm1s6E("NADA")
+        Dim log As String = File.ReadAllText(Path.Combine("Logs", "FuncionesB1.txt"))
+        Assert.Contains("i8Q1Nf , Layout: NADA", log)
+        Assert.Contains("Dm1s6E , Layout: NADA", log)
     End Sub
 
     <Fact>
