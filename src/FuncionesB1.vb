@@ -1,211 +1,182 @@
-Partial Public Class k8BAn9
+Partial Public Class FuncionesB1
+#Region "Declaraciones Compartidas"
+    Private mCompany, fCompany, fPappl As Object
+    Public Const VersionDeFunctions As String = "20150308"
 
-#Region "Business Objects"
+    'Carpetas (formularios, reportes e imagenes)
+    Private oForm As Object
+    Public carpetaFormularios As String = "Forms"
+    Public carpetaReportes As String = "Forms"
+    Public carpetaImagenes As String = "Forms"
 
-    Public Sub createQuery(ByVal Sqlname As String, ByVal sql As String, ByVal queryCategoryName As String, ByVal TipoFila As Object, Optional ByVal existeCategory As Boolean = False)
-        Try
-            If existeCategory Then
-                createQueryCategory(queryCategoryName, TipoFila, "YYYYYYYYYYYYYYYYYYYY")
-            End If
+    'Parametros de la busqueda formateada
+    Public grupoQueryBusqF As String = "Busquedas Formateadas"
 
-            Dim err As String = ""
-            Dim oItem As Object
-            Dim ErrCode As Integer
+    'Se crea nuevea variable para confirmar que no se manden a grabar los mensajes de error en el archivo log al momento de mostrar los errores
+    Public mantenerLogErrores As Boolean = False
+    Public mostrarMensajesExito As Boolean = False
+    Public mostrarMensajesError As Boolean = False
 
-            oItem = TipoFila.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserQueries)
-            oItem.Query = sql
-            oItem.QueryCategory = getIdQueryCat2(queryCategoryName, TipoFila)
-            oItem.QueryDescription = Sqlname
-            ErrCode = oItem.Add
-
-            If ErrCode <> 0 Then
-                TipoFila.GetLastError(ErrCode, err)
-                Utilitario.Util_Log.Escribir_Log("createQuery , Error: " & err, "FuncionesB1")
-            End If
-
-            ' This runs whether or not Add returned an error code.
-            Zq06Mp(oItem)
-        Catch ex As Exception
-            Utilitario.Util_Log.Escribir_Log("createQuery , Error: " & ex.Message.ToString(), "FuncionesB1")
-        End Try
-
-    End Sub
-
-    Public Sub createQueryCategory(ByVal QueryCategoryName As String, Optional ByVal permisos As String = "YYYYYYYYYYYYYYYYYYYY")
-        Try
-            ' The category is created only when the lookup returns -1, so repeated calls do not
-            ' add duplicates.
-            If getIdQueryCat(QueryCategoryName) = -1 Then
-                Dim Category As Object
-                Category = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oQueryCategories)
-                Category.Name = QueryCategoryName
-                Category.Permissions = permisos
-                Category.Add()
-                Zq06Mp(Category)
-            End If
-        Catch ex As Exception
-            Utilitario.Util_Log.Escribir_Log("createQueryCategory , Error: " & ex.Message.ToString(), "FuncionesB1")
-        End Try
-    End Sub
-
-    ''' <summary>
-    ''' This works like the overload above but uses the company object passed in TipoFila instead of
-    ''' fCompany.
-    ''' </summary>
-    Public Sub createQueryCategory(ByVal QueryCategoryName As String, ByVal TipoFila As Object, Optional ByVal permisos As String = "YYYYYYYYYYYYYYYYYYYY")
-        Try
-            If getIdQueryCat2(QueryCategoryName, TipoFila) = -1 Then
-                Dim Category As Object
-                Category = TipoFila.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oQueryCategories)
-                Category.Name = QueryCategoryName
-                Category.Permissions = permisos
-                Category.Add()
-                Zq06Mp(Category)
-            End If
-        Catch ex As Exception
-            Utilitario.Util_Log.Escribir_Log("createQueryCategory , Error: " & ex.Message.ToString(), "FuncionesB1")
-        End Try
-    End Sub
-
-    ''' <summary>
-    ''' Returns True whenever no exception is raised, even if Add reports a nonzero code. "-1" in
-    ''' columnID means no column, so the search is set on the item itself.
-    ''' </summary>
-    Public Function createFormBusquedaFrmt(ByVal QueryName As String, ByVal descrip As String, ByVal ID_Formulario As String, ByVal idItem As String, Optional ByVal columnID As String = "-1", Optional ByVal refresh As Boolean = False, Optional ByVal fieldRefresh As String = "", Optional ByVal forceUpdate As Boolean = True) As Boolean
-        Dim salida As Boolean = False
-        Try
-            createQuery(QueryName, descrip, grupoQueryBusqF, fCompany, True)
-            Dim errcode As Integer = 0
-            Dim oFormSearch As Object = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oFormattedSearches)
-            Dim ok As Boolean = oFormSearch.GetByKey(getIdBusquedaF(ID_Formulario, idItem, columnID))
-            ' An existing search is removed and re-added only when forceUpdate is set. Otherwise
-            ' it is left as it is.
-            If ok And forceUpdate Then
-                errcode = oFormSearch.Remove
-                ok = False
-            End If
-
-            Zq06Mp(oFormSearch)
-
-            ' A new object is used so that the added record does not carry over the key or values
-            ' of the one just loaded.
-            If ok = False Then
-                oFormSearch = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oFormattedSearches)
-                oFormSearch.FormID = ID_Formulario
-                oFormSearch.ItemID = idItem
-                If columnID <> "-1" Then
-                    oFormSearch.ColumnID = columnID
-                End If
-
-                oFormSearch.Action = SAPbobsCOM.BoFormattedSearchActionEnum.bofsaQuery
-
-                oFormSearch.QueryID = getIdQuery(QueryName, getIdQueryCat(Me.grupoQueryBusqF))
-
-                ' Auto-refresh is set only when both refresh is True and a field to watch is
-                ' given. Otherwise refresh is turned off.
-                If refresh And fieldRefresh <> "" Then
-                    oFormSearch.Refresh = SAPbobsCOM.BoYesNoEnum.tYES
-                    ' ByField is tYES for a plain item and tNO when the search is on a column.
-                    If columnID = "-1" Then
-                        oFormSearch.ByField = SAPbobsCOM.BoYesNoEnum.tYES
-                    Else
-                        oFormSearch.ByField = SAPbobsCOM.BoYesNoEnum.tNO
-                    End If
-
-                    oFormSearch.FieldID = fieldRefresh
-                    oFormSearch.ForceRefresh = SAPbobsCOM.BoYesNoEnum.tYES
-                Else
-                    oFormSearch.Refresh = SAPbobsCOM.BoYesNoEnum.tNO
-                End If
-
-                errcode = oFormSearch.Add
-
-                If errcode <> 0 Then
-                    ' descrip is passed ByVal, so the error text written here does not reach the
-                    ' caller.
-                    fCompany.GetLastError(errcode, descrip)
-                End If
-                Zq06Mp(oFormSearch)
-            End If
-
-            salida = True
-        Catch ex As Exception
-
-        End Try
-        Return salida
-    End Function
-
-    ''' <summary>
-    ''' Sets up an active, normal-priority alert on the query every 1 minute, with one
-    ''' internal-message recipient.
-    ''' </summary>
-    Public Sub createAlertManagement_Documents(ByVal nombre As String, ByVal idQueryID As Integer, Optional ByVal UserCode As Integer = 1)
-        Dim oAlertMngPrams As Object
-        Dim oRsult As Object
-        Dim oDocs As Object
-        Dim oLine As Object
-        Dim foo As System.Object
-
-        foo = fCompany.GetCompanyService().GetBusinessService(SAPbobsCOM.ServiceTypes.AlertManagementService)
-
-        oAlertMngPrams = foo.GetDataInterface(SAPbobsCOM.AlertManagementServiceDataInterfaces.atsdiAlertManagement)
-
-        oAlertMngPrams.Name = nombre
-        oAlertMngPrams.QueryID = idQueryID
-        oAlertMngPrams.Active = SAPbobsCOM.BoYesNoEnum.tYES
-        'To 'AlertManagementPriorityEnum
-        oAlertMngPrams.Priority = SAPbobsCOM.AlertManagementPriorityEnum.atp_Normal
-        'Set the frequency interval number
-        oAlertMngPrams.FrequencyInterval = 1
-        'Set the period 'AlertManagementFrequencyType
-        oAlertMngPrams.FrequencyType = SAPbobsCOM.AlertManagementFrequencyType.atfi_Minutes
-        'Set the documents link properties
-        oDocs = oAlertMngPrams.AlertManagementDocuments
-        oLine = oDocs.Add()
-        oLine.UserCode = UserCode
-        'Set send internal property
-        oLine.SendInternal = SAPbobsCOM.BoYesNoEnum.tYES
-        'Add
-        oRsult = foo.AddAlertManagement(oAlertMngPrams)
-    End Sub
-
-    ''' <summary>
-    ''' Returns the user field object for the table and alias, or Nothing if it is not found or an
-    ''' error occurs.
-    ''' </summary>
-    Public Function getCampo(ByVal tableID As String, ByVal AliasID As String) As Object
-        Try
-            Dim oCompany As Object
-            Dim FieldID As Integer
-            Dim oItem As Object
-
-            oCompany = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-            ' For server type "9", CUFD is qualified with the company database name.
-            If fCompany.DbServerType = "9" Then
-                oCompany.DoQuery("select ""FieldID"" from """ & fCompany.CompanyDB & """.CUFD where ""TableID"" = '" & Replace(tableID, "'", "''") & "' and ""AliasID"" = '" & Replace(AliasID, "'", "''") & "'")
-            Else
-                oCompany.DoQuery("select ""FieldID"" from CUFD where ""TableID"" = '" + Replace(tableID, "'", "''") + "' and ""AliasID"" = '" + Replace(AliasID, "'", "''") + "'")
-            End If
-
-            FieldID = 0
-            FieldID = oCompany.Fields.Item(0).Value.ToString
-
-            oItem = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
-            oItem.GetByKey(tableID, FieldID)
-
-            ' The name check confirms that GetByKey loaded the field that was asked for.
-            If oItem.Name = AliasID Then
-                getCampo = oItem
-            Else
-                getCampo = Nothing
-            End If
-
-        Catch ex As Exception
-            Utilitario.Util_Log.Escribir_Log("getCampo , Error: " + ex.Message.ToString, "FuncionesB1")
-            getCampo = Nothing
-        End Try
-    End Function
-
+    'Se crean nuevas variables de conexion a la base de datos para evitar errores con clases pequeñas
+    Public BD As String = Nothing
+    Public TipoServer As String = Nothing
+    Public NombreAddon As String = ""
 #End Region
+
+    Public Sub New(ByVal company As Object, ByVal application As Object)
+        fCompany = company
+        fPappl = application
+    End Sub
+
+#Region "Dispose objetos"
+    Public Sub Zq06Mp(objeto As Object)
+        Try
+            Runtime.InteropServices.Marshal.ReleaseComObject(objeto)
+            objeto = Nothing
+            GC.Collect()
+        Catch ex As Exception
+            Utilitario.Util_Log.Escribir_Log("Release Catch:" & ex.Message.ToString(), "FuncionesB1")
+        End Try
+    End Sub
+#End Region
+
+    ''' <summary>
+    ''' Returns False when the setup table was just created, the add-on has no row, or its stored
+    ''' version is older, meaning the structure must be built or updated. Returns True when the
+    ''' stored version is equal or newer.
+    ''' </summary>
+    Public Function d7Y6Zc(ByVal addon As String, ByVal versionAddon As String) As Boolean
+        Dim resultado As Boolean = False
+        Try
+            'Validamos inexistencia de la tabla para crearla
+            If Not checkCampoBD("@SS_SETUP", "SS_VERS") Then
+                s4J6Lx("SS_SETUP", "Setup de AddOn's de WELREVEX", BoUTBTableType.bott_NoObject) ' Creamos la tabla de setup si no existe
+            Else
+                ' Recuperar la versión actual si ya esta instalado
+                Dim rstEstructuras As Object
+                ' HANA needs double-quoted identifiers, while SQL Server uses brackets. Single
+                ' quotes in the add-on name are doubled so they stay inside the literal.
+                If fCompany.DbServerType = BoDataServerTypes.dst_HANADB Then
+                    rstEstructuras = i9ERs8("SELECT * FROM ""@SS_SETUP"" WHERE ""U_SS_ADDN"" = '" & Replace(addon, "'", "''") & "' ORDER BY ""U_SS_VERS"" DESC")
+                Else
+                    rstEstructuras = i9ERs8("SELECT * FROM [@SS_SETUP] WHERE U_SS_ADDN = '" & Replace(addon, "'", "''") & "' ORDER BY U_SS_VERS DESC")
+                End If
+
+                ' Because rows are ordered by version descending, the first row holds the highest
+                ' installed version for this add-on.
+                If rstEstructuras.EoF Then
+                    fPappl.MessageBox("Se creará la estructura de datos para el Add-On " & addon)
+                Else
+                    ' Versions are compared as strings, so they must share one fixed-width format
+                    ' (such as "20150308") for text order to match version order. For example, "9"
+                    ' sorts after "10".
+                    If rstEstructuras.Fields.Item("U_SS_VERS").Value.ToString < versionAddon Then
+                        fPappl.MessageBox("Se actualizará la estructura de datos para el Add-On " & addon & " de versión " & rstEstructuras.Fields.Item("U_SS_VERS").Value.ToString() & " a " & versionAddon)
+                    ElseIf rstEstructuras.Fields.Item("U_SS_VERS").Value.ToString > versionAddon Then
+                        fPappl.MessageBox("Se detectó una versión del Add-On " & addon & " más avanzada (" & rstEstructuras.Fields.Item("U_SS_VERS").Value.ToString() & ") instalada previamente. No se recomienda el uso de la versión que está intentando ejecutar (" & versionAddon & ")")
+                        resultado = True
+                    ElseIf rstEstructuras.Fields.Item("U_SS_VERS").Value.ToString = versionAddon Then
+                        'Indicamos una estructura sin cambios
+                        resultado = True
+                    End If
+                End If
+                Zq06Mp(rstEstructuras)
+            End If
+
+        Catch ex As Exception
+            ' Errors are swallowed and the function returns False, so a failure here reads as
+            ' "structure needs creating or updating".
+            If mostrarMensajesError = True Then
+                fPappl.StatusBar.SetText(ex.Message, SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Warning)
+            End If
+        End Try
+        Return resultado
+    End Function
+
+    Public Sub b1DFy2()
+        Try
+            If Not checkCampoBD("@SS_SETUP", "SS_VERS") Then
+                s4J6Lx("SS_SETUP", "Setup de AddOn's de EvtaRen", BoUTBTableType.bott_NoObject) ' Creamos la tabla de setup si no existe
+            End If
+        Catch ex As Exception
+            If mostrarMensajesError = True Then
+                fPappl.StatusBar.SetText(ex.Message, SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Warning)
+            End If
+        End Try
+    End Sub
+
+    Public Sub Ec1e5R(addon As String, versionAddon As String)
+        Dim codigoError As Integer = 0
+        Dim mensajeError As String = ""
+        Dim tablaSetup As Object
+
+        Try
+            tablaSetup = fCompany.UserTables.Item("SS_SETUP")
+            tablaSetup.Code = Wm4d7D("Code", "@SS_SETUP", "", 1)
+            tablaSetup.Name = Wm4d7D("Code", "@SS_SETUP", "", 1)
+            tablaSetup.UserFields.Fields.Item("U_SS_ADDN").Value = addon.ToString()
+            tablaSetup.UserFields.Fields.Item("U_SS_VERS").Value = versionAddon.ToString()
+            Dim consulta As String = ""
+            If fCompany.DbServerType = SAPbobsCOM.BoDataServerTypes.dst_HANADB Then
+                ' The licence from this add-on's latest row (highest Code) is copied into the new
+                ' row so that it is carried forward. If nothing is found, the field is left unset.
+                consulta = "SELECT TOP 1  ""U_SS_LICEN"" FROM ""@SS_SETUP"" WHERE ""U_SS_ADDN"" = '" & Replace(addon, "'", "''") & "' ORDER BY ""Code"" DESC"
+            Else
+                consulta = "SELECT TOP 1  U_SS_LICEN FROM ""@SS_SETUP"" WHERE U_SS_ADDN = '" & Replace(addon, "'", "''") & "' ORDER BY Code DESC"
+            End If
+            Dim licencia As String = a9ADf4(consulta, "U_SS_LICEN", "").ToString()
+            If licencia <> "" Then
+                tablaSetup.UserFields.Fields.Item("U_SS_LICEN").Value = licencia.ToString()
+            End If
+            tablaSetup.Add()
+            ' Add reports failure through the company error code rather than an exception. Zero
+            ' means the row was stored.
+            fCompany.GetLastError(codigoError, mensajeError)
+            If codigoError <> 0 Then
+                fPappl.StatusBar.SetText(addon & " Error al ingresar configuracion previa: " & mensajeError, SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error)
+            Else
+                fPappl.StatusBar.SetText(addon & "  Configuracion previa Ingresada", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
+            End If
+        Catch ex As Exception
+            ' Unlike the other methods, this message is shown regardless of mostrarMensajesError.
+            MsgBox(ex.Message)
+        Finally
+            tablaSetup = Nothing
+            GC.Collect()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Carga un menu objetivo, remplazando el ex
+    ''' </summary>
+    ''' <param name="nombreFormulario">Menu a reemplazar</param>
+    ''' <remarks></remarks>
+    Public Sub p6K7Nc(nombreFormulario As String, Optional cerrar As Boolean = False)
+        Try
+            If cerrar = True Then
+                ' With cerrar set, nothing is loaded and the already-open form with this ID is
+                ' closed.
+                fPappl.Forms.Item(nombreFormulario.ToString()).Close()
+            Else
+                'Carga de menu XML
+                Dim documentoXml As New Xml.XmlDocument()
+                ' With no resolver, external DTDs and entities referenced by the file are not
+                ' fetched.
+                documentoXml.XmlResolver = Nothing
+                Dim rutaArchivo As String
+                ' For example, nombreFormulario "Pedido" gives StartupPath\Forms\Pedido.srf.
+                rutaArchivo = Application.StartupPath & "\" & carpetaFormularios & "\" & nombreFormulario & ".srf"
+                documentoXml.Load(rutaArchivo)
+                fPappl.LoadBatchActions(documentoXml.InnerXml)
+            End If
+
+        Catch ex As Exception
+            If mostrarMensajesError = True Then
+                fPappl.StatusBar.SetText(ex.Message, SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Warning)
+            End If
+            ' On a load failure, any partly created form with this ID is closed.
+            If Ej4y0W(nombreFormulario, TipoObjeto.Usuario) Then fPappl.Forms.Item(nombreFormulario).Close()
+        End Try
+    End Sub
 
 End Class

@@ -5,7 +5,7 @@ Public Class Arranque
     Public ReadOnly Archivo As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"), "empresa.db")
     Public ReadOnly Aplicacion As SAPbouiCOM.Application
     Public ReadOnly Compania As SAPbobsCOM.Company
-    Public ReadOnly Funciones As k8BAn9
+    Public ReadOnly Funciones As FuncionesB1
 
     Public Sub New()
         Directory.CreateDirectory(Path.GetDirectoryName(Archivo))
@@ -13,7 +13,7 @@ Public Class Arranque
         guiApi.Connect(Archivo)
         Aplicacion = guiApi.GetApplication()
         Compania = Aplicacion.Company.GetDICompany()
-        Funciones = New k8BAn9(Compania, Aplicacion)
+        Funciones = New FuncionesB1(Compania, Aplicacion)
     End Sub
 
     ' Runs SQL of the test's own on the company file, with the values as parameters; the first value read.
@@ -34,7 +34,7 @@ End Class
 ' A test class with a start of its own: the fixture and its functions class.
 Public MustInherit Class ConArranque
     Implements IClassFixture(Of Arranque)
-    Protected ReadOnly A As Arranque, F As k8BAn9
+    Protected ReadOnly A As Arranque, F As FuncionesB1
 
     Protected Sub New(ByVal arranque As Arranque)
         A = arranque

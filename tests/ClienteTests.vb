@@ -18,9 +18,9 @@ Public Class ClienteTests
         Dim formulario As SAPbouiCOM.Form = A.Aplicacion.Forms.Item("PRUEBA")
         Cargar("PRUEBA2", "PRUEBA")
         Assert.Equal(2, F.Dm13Fo("PRUEBA"))
-        Assert.True(F.Ej4y0W("PRUEBA", k8BAn9.TipoObjeto.Standard, 2))
-        Assert.False(F.Ej4y0W("PRUEBA", k8BAn9.TipoObjeto.Standard, 3))
-        Assert.True(F.Ej4y0W("PRUEBA2", k8BAn9.TipoObjeto.Usuario))
+        Assert.True(F.Ej4y0W("PRUEBA", FuncionesB1.TipoObjeto.Standard, 2))
+        Assert.False(F.Ej4y0W("PRUEBA", FuncionesB1.TipoObjeto.Standard, 3))
+        Assert.True(F.Ej4y0W("PRUEBA2", FuncionesB1.TipoObjeto.Usuario))
         Dim evento As New ItemEvent With {.FormUID = "PRUEBA", .ItemUID = "txtCod"}
         Assert.Same(formulario, F.Wr26Nd(evento))
         Assert.Same(formulario.Items.Item("txtCod"), F.a3EGo8(evento))
@@ -39,11 +39,11 @@ Public Class ClienteTests
         Cargar("C1", "CIERRE").Mode = BoFormMode.fm_UPDATE_MODE
         Cargar("C2", "CIERRE")
         Cargar("C3", "OTRO")
-        F.Es96Rf("CIERRE", k8BAn9.TipoObjeto.Standard)
+        F.Es96Rf("CIERRE", FuncionesB1.TipoObjeto.Standard)
         Assert.Equal(0, F.Dm13Fo("CIERRE"))
-        Assert.True(F.Ej4y0W("C3", k8BAn9.TipoObjeto.Usuario))
-        F.Es96Rf("C3", k8BAn9.TipoObjeto.Usuario)
-        Assert.False(F.Ej4y0W("C3", k8BAn9.TipoObjeto.Usuario))
+        Assert.True(F.Ej4y0W("C3", FuncionesB1.TipoObjeto.Usuario))
+        F.Es96Rf("C3", FuncionesB1.TipoObjeto.Usuario)
+        Assert.False(F.Ej4y0W("C3", FuncionesB1.TipoObjeto.Usuario))
     End Sub
 
     <Fact>

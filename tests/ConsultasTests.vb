@@ -21,13 +21,13 @@ Public Class ConsultasTests
         A.Sql("INSERT INTO OQUT (DocEntry, DocNum) VALUES (4, 100)")
         A.Sql("INSERT INTO ORIN (DocEntry, DocNum) VALUES (5, 100)")
         A.Sql("INSERT INTO ODRF (DocEntry, DocNum, ObjType) VALUES (6, 100, @p0), (7, 100, @p1)", "13", "17")
-        Assert.Equal(1, F.getDocEntry("100", k8BAn9.TipoDocumento.FacturaInmediata, Nothing))
-        Assert.Equal(2, F.getDocEntry("100", k8BAn9.TipoDocumento.FacturaReserva, Nothing))
-        Assert.Equal(3, F.getDocEntry("100", k8BAn9.TipoDocumento.NotaDebito, Nothing))
-        Assert.Equal(4, F.getDocEntry("100", k8BAn9.TipoDocumento.Cotizacion, Nothing))
-        Assert.Equal(5, F.getDocEntry("100", k8BAn9.TipoDocumento.NotaCredito, Nothing))
-        Assert.Equal(7, F.getDocEntry("100", k8BAn9.TipoDocumento.DocumentoPreliminar, 17))
-        Assert.Equal(-1, F.getDocEntry("999", k8BAn9.TipoDocumento.Cotizacion, Nothing))
+        Assert.Equal(1, F.getDocEntry("100", FuncionesB1.TipoDocumento.FacturaInmediata, Nothing))
+        Assert.Equal(2, F.getDocEntry("100", FuncionesB1.TipoDocumento.FacturaReserva, Nothing))
+        Assert.Equal(3, F.getDocEntry("100", FuncionesB1.TipoDocumento.NotaDebito, Nothing))
+        Assert.Equal(4, F.getDocEntry("100", FuncionesB1.TipoDocumento.Cotizacion, Nothing))
+        Assert.Equal(5, F.getDocEntry("100", FuncionesB1.TipoDocumento.NotaCredito, Nothing))
+        Assert.Equal(7, F.getDocEntry("100", FuncionesB1.TipoDocumento.DocumentoPreliminar, 17))
+        Assert.Equal(-1, F.getDocEntry("999", FuncionesB1.TipoDocumento.Cotizacion, Nothing))
     End Sub
 
     <Fact>
@@ -40,11 +40,11 @@ Public Class ConsultasTests
     <Fact>
     Public Sub J16_AccountBetweenCodeNameFormatAndSegmented()
         A.Sql("INSERT INTO OACT (AcctCode, AcctName, FormatCode, Segment_0, Segment_1, Segment_2) VALUES (@p0, @p1, @p2, @p3, @p4, @p5)", "_SYS01", "Caja", "110001", "1", "100", "01")
-        Assert.Equal("Caja", F.z7B2Xg("_SYS01", k8BAn9.CampoCuenta.AcctCode, k8BAn9.CampoCuenta.AcctName))
-        Assert.Equal("110001", F.z7B2Xg("Caja", k8BAn9.CampoCuenta.AcctName, k8BAn9.CampoCuenta.FormatCode))
-        Assert.Equal("_SYS01", F.z7B2Xg("110001", k8BAn9.CampoCuenta.FormatCode, k8BAn9.CampoCuenta.AcctCode))
-        Assert.Equal("_SYS01", F.z7B2Xg("1-100-01", k8BAn9.CampoCuenta.SegmentedCode, k8BAn9.CampoCuenta.AcctCode))
-        Assert.Equal("", F.z7B2Xg("999", k8BAn9.CampoCuenta.AcctCode, k8BAn9.CampoCuenta.AcctName))
+        Assert.Equal("Caja", F.z7B2Xg("_SYS01", FuncionesB1.CampoCuenta.AcctCode, FuncionesB1.CampoCuenta.AcctName))
+        Assert.Equal("110001", F.z7B2Xg("Caja", FuncionesB1.CampoCuenta.AcctName, FuncionesB1.CampoCuenta.FormatCode))
+        Assert.Equal("_SYS01", F.z7B2Xg("110001", FuncionesB1.CampoCuenta.FormatCode, FuncionesB1.CampoCuenta.AcctCode))
+        Assert.Equal("_SYS01", F.z7B2Xg("1-100-01", FuncionesB1.CampoCuenta.SegmentedCode, FuncionesB1.CampoCuenta.AcctCode))
+        Assert.Equal("", F.z7B2Xg("999", FuncionesB1.CampoCuenta.AcctCode, FuncionesB1.CampoCuenta.AcctName))
     End Sub
 
     <Fact>
@@ -54,7 +54,7 @@ Public Class ConsultasTests
         Assert.Equal(New Date(2012, 1, 1), fecha)
         F.DateToString(New Date(2024, 3, 5), texto)
         Assert.Equal("20240305", texto)
-        Assert.Equal("{d'2024-03-05'}", k8BAn9.c3E4Zs(New Date(2024, 3, 5)))
+        Assert.Equal("{d'2024-03-05'}", FuncionesB1.c3E4Zs(New Date(2024, 3, 5)))
     End Sub
 
     <Fact>

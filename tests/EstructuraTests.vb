@@ -112,12 +112,12 @@ Public Class EstructuraTests
     Public Sub J7_FieldLinkedToTableAndToUdo()
         F.s4J6Lx("TBL8", "Tabla", BoUTBTableType.bott_NoObject)
         Campos("@TBL8", "CLI", "DOC")
-        F.VincularCampo("@TBL8", "CLI", "TBL3", k8BAn9.TipoVinculo.TipoTabla)
-        F.VincularCampo("@TBL8", "DOC", "MIUDO", k8BAn9.TipoVinculo.TipoUdo)
+        F.VincularCampo("@TBL8", "CLI", "TBL3", FuncionesB1.TipoVinculo.TipoTabla)
+        F.VincularCampo("@TBL8", "DOC", "MIUDO", FuncionesB1.TipoVinculo.TipoUdo)
         Assert.Equal("TBL3|,|MIUDO", A.Sql("SELECT group_concat(RTable || '|' || RelUDO) FROM CUFD WHERE TableID = @p0", "@TBL8"))
         A.Sql("CREATE TRIGGER Falla BEFORE UPDATE ON CUFD WHEN NEW.RelUDO = 'FALLA' BEGIN SELECT RAISE(ABORT, 'sin enlace'); END")
         F.mostrarMensajesError = True
-        F.VincularCampo("@TBL8", "CLI", "FALLA", k8BAn9.TipoVinculo.TipoUdo)
+        F.VincularCampo("@TBL8", "CLI", "FALLA", FuncionesB1.TipoVinculo.TipoUdo)
         F.mostrarMensajesError = False
         Assert.Matches("(?s)^Campo CLI: .*sin enlace", A.Aplicacion.StatusBar.Text)
     End Sub

@@ -1,4 +1,4 @@
-Partial Public Class k8BAn9
+Partial Public Class FuncionesB1
     Public Function AddPlacedItem(ByVal surface As Object, ByVal itemContent As Object, ByVal itemKey As String, ByVal offsetLeft As Integer, ByVal offsetTop As Integer, Optional ByVal referenceKey As String = "", Optional ByVal itemWidth As Integer = -1, Optional ByVal itemHeight As Integer = -1, Optional ByVal sameSizeAsReference As Boolean = False, Optional ByVal isVisible As Boolean = True) As Object
 
         Try

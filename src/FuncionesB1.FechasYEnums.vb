@@ -1,4 +1,4 @@
-Partial Public Class k8BAn9
+Partial Public Class FuncionesB1
 
 #Region " - Class Options - "
     ' ----------------------------------------------------------------------------------------------------

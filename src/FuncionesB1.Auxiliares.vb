@@ -1,4 +1,4 @@
-Partial Public Class k8BAn9
+Partial Public Class FuncionesB1
 
     ' Devuelve el valor como texto; el valor por defecto si es nulo, o si es vacío y no se conserva el vacío
     Public Function Sw53As(ByVal valor As Object, ByVal conservarVacio As Boolean, ByVal valorDefecto As String) As String

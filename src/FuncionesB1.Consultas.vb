@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports System.Data
 Imports System.Text.ASCIIEncoding
-Partial Public Class k8BAn9
+Partial Public Class FuncionesB1
 
     'regresa un Entero
     Public Function f1C9Zb(bankCode As String) As Integer

@@ -1,7 +1,7 @@
 Imports System.Security.Cryptography
 Imports System.Data.SqlClient
 
-Partial Public Class k8BAn9
+Partial Public Class FuncionesB1
 
     ''' <summary>
     ''' The deepest non-empty name picks the level, and subSubMenu is tested first, so a deeper name

@@ -3,7 +3,7 @@ Imports System.Data.SqlClient
 Imports System.Windows.Forms
 Imports System.Runtime.InteropServices
 
-Partial Public Class k8BAn9
+Partial Public Class FuncionesB1
 
 
     Public Sub Dm1s6E(ByVal nombreLayout As String, Optional ByVal actualizarQuery As Boolean = False)

@@ -1,4 +1,4 @@
-Partial Public Class k8BAn9
+Partial Public Class FuncionesB1
 
     ''' <summary>
     ''' Returns the saved query's key for a name within a category, or -1 when nothing matches or

@@ -1,4 +1,4 @@
-Partial Public Class k8BAn9
+Partial Public Class FuncionesB1
 
     Function AddFormItem(ByVal form As Object, ByVal itemType As Object, ByVal itemUid As String, ByVal caption As String, ByVal itemLeft As Integer, ByVal itemTop As Integer, ByVal itemWidth As Integer, ByVal itemHeight As Integer, Optional ByVal pane As Integer = 0, Optional ByVal displayDesc As Boolean = False) As Boolean
         Try

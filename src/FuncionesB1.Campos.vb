@@ -2,7 +2,7 @@ Imports System.Net.Mail
 Imports System.Runtime.InteropServices
 
 
-Partial Public Class k8BAn9
+Partial Public Class FuncionesB1
 
 #Region "Variables Globales"
 

@@ -3,7 +3,7 @@ Imports System.Data.OleDb
 Imports System.Security.Permissions
 
 
-Partial Public Class k8BAn9
+Partial Public Class FuncionesB1
     ''' <summary>
     ''' If Item throws, for example on a missing parent id, the Catch logs the error and no entry is
     ''' added. A position of -1 means append.
