@@ -1,7 +1,7 @@
 Partial Public Class FuncionesB1
 
     ' Devuelve el valor como texto; el valor por defecto si es nulo, o si es vacío y no se conserva el vacío
-    Public Function Sw53As(ByVal valor As Object, ByVal conservarVacio As Boolean, ByVal valorDefecto As String) As String
+    Public Function ValorComoTexto(ByVal valor As Object, ByVal conservarVacio As Boolean, ByVal valorDefecto As String) As String
         If valor Is Nothing OrElse IsDBNull(valor) Then Return valorDefecto
         Dim texto As String = valor.ToString()
         If texto = "" AndAlso Not conservarVacio Then Return valorDefecto
@@ -9,10 +9,10 @@ Partial Public Class FuncionesB1
     End Function
 
     ' Siguiente código: el mayor valor numérico del campo en la tabla (con la condición, si la hay) más el paso
-    Public Function Wm4d7D(ByVal campo As String, ByVal tabla As String, ByVal condicion As String, ByVal paso As Integer) As String
+    Public Function SiguienteCodigo(ByVal campo As String, ByVal tabla As String, ByVal condicion As String, ByVal paso As Integer) As String
         Dim consulta As String = "SELECT MAX(CAST(""" & campo & """ AS INTEGER)) FROM """ & tabla & """"
         If condicion <> "" Then consulta &= " WHERE " & condicion
-        Return (CInt(o3YSm6(consulta, 0, "0")) + paso).ToString()
+        Return (CInt(getRSvalueByIndex(consulta, 0, "0")) + paso).ToString()
     End Function
 
     ' Elimina las consultas de la categoría; crea la categoría si no existe
@@ -22,14 +22,14 @@ Partial Public Class FuncionesB1
             If idCategoria = -1 Then
                 createQueryCategory(categoria, permisos)
             Else
-                Dim consultas As Object = i9ERs8("SELECT ""IntrnalKey"" FROM ""OUQR"" WHERE ""QCategory"" = " & idCategoria)
+                Dim consultas As Object = getRS("SELECT ""IntrnalKey"" FROM ""OUQR"" WHERE ""QCategory"" = " & idCategoria)
                 Dim oUsrQueries As Object = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserQueries)
                 Do While Not consultas.EoF
                     If oUsrQueries.GetByKey(consultas.Fields.Item(0).Value, idCategoria) Then oUsrQueries.Remove()
                     consultas.MoveNext()
                 Loop
-                Zq06Mp(oUsrQueries)
-                Zq06Mp(consultas)
+                LiberarObjeto(oUsrQueries)
+                LiberarObjeto(consultas)
             End If
         Catch ex As Exception
             Utilitario.Util_Log.Escribir_Log("EliminarQuery , Error: " & ex.Message.ToString(), "FuncionesB1")

@@ -2,7 +2,7 @@ Partial Public Class FuncionesB1
 
 #Region "Conexion"
 
-    Public Function z6M5Fi(ByVal server As String, ByVal companyDB As String, ByVal userName As String, ByVal password As String, ByVal language As Object, ByVal dbUserName As String, ByVal dbPassword As String, ByVal dbServerType As Object, ByVal licenseServer As String) As Object
+    Public Function ConnectCompany(ByVal server As String, ByVal companyDB As String, ByVal userName As String, ByVal password As String, ByVal language As Object, ByVal dbUserName As String, ByVal dbPassword As String, ByVal dbServerType As Object, ByVal licenseServer As String) As Object
 
         Try
 
@@ -41,7 +41,7 @@ Partial Public Class FuncionesB1
     ''' <summary>
     ''' oCompany is passed ByVal, so setting it to Nothing clears only this local reference.
     ''' </summary>
-    Public Sub Yj1c9H(ByVal oCompany As Object)
+    Public Sub DisconnectCompany(ByVal oCompany As Object)
 
         oCompany.Disconnect()
 
@@ -50,7 +50,7 @@ Partial Public Class FuncionesB1
 
     End Sub
 
-    Public Function Tj63Rc(ByVal fileName As String, Optional ByVal path As String = "") As Object
+    Public Function OpenExcel(ByVal fileName As String, Optional ByVal path As String = "") As Object
         Try
             Dim mCon As Object = CreateObject("ADODB.Connection")
             mCon.CommandTimeout = 1200 ' 20 Minutos
@@ -89,11 +89,11 @@ Partial Public Class FuncionesB1
 
     End Function
 
-    Public Function r1KLx3(ByVal query As String, ByVal fileName As String, Optional ByVal path As String = "") As Object
+    Public Function PrepareExcelQuery(ByVal query As String, ByVal fileName As String, Optional ByVal path As String = "") As Object
 
         Try
 
-            Dim mcon As Object = Tj63Rc(fileName, path)
+            Dim mcon As Object = OpenExcel(fileName, path)
             Dim mCmd As Object = CreateObject("ADODB.Command")
             mCmd.ActiveConnection = mcon
             mCmd.CommandText = query
@@ -111,7 +111,7 @@ Partial Public Class FuncionesB1
 
 #Region "Utilidades"
 
-    Public Function w7KAt6() As Boolean
+    Public Function IsSpanish() As Boolean
 
         Dim Chk As Boolean = False
 
@@ -132,7 +132,7 @@ Partial Public Class FuncionesB1
 
     End Function
 
-    Public Function t4NXw5(ByVal message As String, ByVal fileName As String, Optional ByVal path As String = "Default") As Boolean
+    Public Function WriteLog(ByVal message As String, ByVal fileName As String, Optional ByVal path As String = "Default") As Boolean
         Try
             If path = "Default" Then
                 path = System.IO.Directory.GetCurrentDirectory & "\Logs"
@@ -152,9 +152,9 @@ Partial Public Class FuncionesB1
 
     End Function
 
-    Public Function p6GKz8(ByVal message As String, Optional ByVal defaultButton As Integer = 1) As Integer
+    Public Function AskYesNo(ByVal message As String, Optional ByVal defaultButton As Integer = 1) As Integer
 
-        If w7KAt6() Then
+        If IsSpanish() Then
             ' The return value is the 1-based button index: 1 for yes, 2 for no.
             Return fPappl.MessageBox(message, defaultButton, "Sí", "No")
         Else
@@ -167,7 +167,7 @@ Partial Public Class FuncionesB1
     ''' Returns the TypeEx of the first selected form, or an empty string with the ByRef values
     ''' untouched when none is selected.
     ''' </summary>
-    Public Function s8L3Az(Optional ByRef uniqueID As String = "", Optional ByRef typeCount As Integer = 0) As String
+    Public Function GetSelectedFormType(Optional ByRef uniqueID As String = "", Optional ByRef typeCount As Integer = 0) As String
 
         For i As Integer = 0 To fPappl.Forms.Count - 1
 
@@ -183,7 +183,7 @@ Partial Public Class FuncionesB1
 
     End Function
 
-    Public Sub Rx14Ms()
+    Public Sub GuardarConfiguracionServicios()
 
         Dim mErr As Integer = 0
         Dim mDesc As String = ""
@@ -241,7 +241,7 @@ Partial Public Class FuncionesB1
 
     End Sub
 
-    Public Shared Function c3E4Zs(ByVal fecha As Date) As String
+    Public Shared Function FechaODBC(ByVal fecha As Date) As String
 
         Dim a As String = CStr(fecha.Year)
         Dim m As String = CStr(fecha.Month)

@@ -4,7 +4,7 @@ Imports System.Text.ASCIIEncoding
 Partial Public Class FuncionesB1
 
     'regresa un Entero
-    Public Function f1C9Zb(bankCode As String) As Integer
+    Public Function getIdBanco(bankCode As String) As Integer
         Dim lRetCode As Integer
         Try
             Dim lsqlstr As String
@@ -30,7 +30,7 @@ Partial Public Class FuncionesB1
             Else
                 lRetCode = -1
             End If
-            Zq06Mp(oRecordSet)
+            LiberarObjeto(oRecordSet)
 
         Catch ex As Exception
             lRetCode = -1
@@ -41,7 +41,7 @@ Partial Public Class FuncionesB1
 
 
     'regresa un Entero
-    Public Function Pn59Bw(tableId As String, aliasId As String) As Integer
+    Public Function getIdUserField(tableId As String, aliasId As String) As Integer
         Dim lRetCode As Integer
         Dim oRecordSet
         Dim lsqlstr As String = ""
@@ -63,7 +63,7 @@ Partial Public Class FuncionesB1
             Else
                 lRetCode = -1
             End If
-            Zq06Mp(oRecordSet)
+            LiberarObjeto(oRecordSet)
         Catch ex As Exception
             ' The failing query text is logged with the message.
             Utilitario.Util_Log.Escribir_Log("getIdUserField , Error: " & ex.Message.ToString & " Qry: " & lsqlstr, "FuncionesB1")
@@ -72,7 +72,7 @@ Partial Public Class FuncionesB1
         Return lRetCode
     End Function
 
-    Public Function Wr26Nd(pVal As Object)
+    Public Function GetEventForm(pVal As Object)
         Try
             Return fPappl.Forms.Item(pVal.FormUID)
         Catch ex As Exception
@@ -80,7 +80,7 @@ Partial Public Class FuncionesB1
         End Try
     End Function
 
-    Public Function Wm42Fg()
+    Public Function GetActiveForm()
         Try
             Return fPappl.Forms.ActiveForm()
         Catch ex As Exception
@@ -88,15 +88,15 @@ Partial Public Class FuncionesB1
         End Try
     End Function
 
-    Public Function a3EGo8(pVal As Object)
+    Public Function GetEventItem(pVal As Object)
         Try
-            Return Wr26Nd(pVal).Items.Item(pVal.ItemUID)
+            Return GetEventForm(pVal).Items.Item(pVal.ItemUID)
         Catch ex As Exception
             Return Nothing
         End Try
     End Function
 
-    Public Function i9ERs8(query As String)
+    Public Function getRS(query As String)
         Dim oRs = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
         Try
             ' Query errors are swallowed, so the caller always gets the recordset object and must
@@ -108,7 +108,7 @@ Partial Public Class FuncionesB1
 
         Return oRs
     End Function
-    Public Function Ls4m1J(query As String, company As Object)
+    Public Function getRSCompany(query As String, company As Object)
         Dim oRs = company.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
         Try
             oRs.DoQuery(query)
@@ -119,52 +119,52 @@ Partial Public Class FuncionesB1
         Return oRs
     End Function
 
-    Public Function g2L6Yc(query As String, fieldName As String, company As Object, Optional defaultValue As String = "") As String
+    Public Function getRSvalueCompany(query As String, fieldName As String, company As Object, Optional defaultValue As String = "") As String
         ' The default is assigned first so it is what comes back if any later step throws.
-        g2L6Yc = defaultValue
+        getRSvalueCompany = defaultValue
         Try
-            Dim oRs = Ls4m1J(query, company)
-            g2L6Yc = Sw53As(oRs.Fields.Item(fieldName).Value, False, defaultValue)
-            Zq06Mp(oRs)
+            Dim oRs = getRSCompany(query, company)
+            getRSvalueCompany = ValorComoTexto(oRs.Fields.Item(fieldName).Value, False, defaultValue)
+            LiberarObjeto(oRs)
         Catch ex As Exception
 
         End Try
     End Function
 
 
-    Public Function a9ADf4(query As String, fieldName As String, Optional defaultValue As String = "") As String
-        a9ADf4 = defaultValue
+    Public Function getRSvalue(query As String, fieldName As String, Optional defaultValue As String = "") As String
+        getRSvalue = defaultValue
         Try
-            Dim oRs = i9ERs8(query)
-            a9ADf4 = Sw53As(oRs.Fields.Item(fieldName).Value, False, defaultValue)
-            Zq06Mp(oRs)
+            Dim oRs = getRS(query)
+            getRSvalue = ValorComoTexto(oRs.Fields.Item(fieldName).Value, False, defaultValue)
+            LiberarObjeto(oRs)
         Catch ex As Exception
             Utilitario.Util_Log.Escribir_Log("getRSvalue Catch:" & ex.Message.ToString & "-QUERY: " & query, "FuncionesB1")
         End Try
 
     End Function
 
-    Public Function o3YSm6(query As String, Optional fieldIndex As Integer = 0, Optional defaultValue As String = "") As String
-        o3YSm6 = defaultValue
+    Public Function getRSvalueByIndex(query As String, Optional fieldIndex As Integer = 0, Optional defaultValue As String = "") As String
+        getRSvalueByIndex = defaultValue
         Try
-            Dim oRs = i9ERs8(query)
-            o3YSm6 = Sw53As(oRs.Fields.Item(fieldIndex).Value, False, defaultValue)
-            Zq06Mp(oRs)
+            Dim oRs = getRS(query)
+            getRSvalueByIndex = ValorComoTexto(oRs.Fields.Item(fieldIndex).Value, False, defaultValue)
+            LiberarObjeto(oRs)
         Catch ex As Exception
 
 
         End Try
     End Function
 
-    Function Cp65Df(combo As Object, Optional byValue As Boolean = True, Optional defaultValue As String = "") As String
-        Cp65Df = defaultValue
+    Function GetComboValue(combo As Object, Optional byValue As Boolean = True, Optional defaultValue As String = "") As String
+        GetComboValue = defaultValue
         Try
             If byValue Then
                 ' Any exception reading the selection, such as when nothing is selected, leaves
                 ' the default in place.
-                Cp65Df = combo.Selected.Value
+                GetComboValue = combo.Selected.Value
             Else
-                Cp65Df = combo.Selected.Description
+                GetComboValue = combo.Selected.Description
             End If
 
         Catch ex As Exception
@@ -172,16 +172,16 @@ Partial Public Class FuncionesB1
         End Try
     End Function
 
-    Sub Hk12Rx(pVal As Object, Optional column As String = "")
+    Sub AsignarSeleccionCFL(pVal As Object, Optional column As String = "")
         Try
             ' The event object is read for both the target item and the chooser's SelectedObjects;
             ' only row 0 of the selection is used.
             Dim oForm As Object = pVal
             If column = "" Then
                 ' With no column name, column index 0 of the selection is copied.
-                Wr26Nd(pVal).Items.Item(pVal.ItemUID).Specific.String = oForm.SelectedObjects.GetValue(0, 0)
+                GetEventForm(pVal).Items.Item(pVal.ItemUID).Specific.String = oForm.SelectedObjects.GetValue(0, 0)
             Else
-                Wr26Nd(pVal).Items.Item(pVal.ItemUID).Specific.String = oForm.SelectedObjects.GetValue(column, 0)
+                GetEventForm(pVal).Items.Item(pVal.ItemUID).Specific.String = oForm.SelectedObjects.GetValue(column, 0)
             End If
         Catch ex As Exception
 
@@ -189,8 +189,8 @@ Partial Public Class FuncionesB1
 
     End Sub
 
-    Public Function z7B2Xg(accountValue As String, fromType As CampoCuenta, toType As CampoCuenta) As String
-        z7B2Xg = ""
+    Public Function ConvertirCuenta(accountValue As String, fromType As CampoCuenta, toType As CampoCuenta) As String
+        ConvertirCuenta = ""
         Try
             Dim to_vcQry As String = ""
 
@@ -244,7 +244,7 @@ Partial Public Class FuncionesB1
             vcSql &= "as Cuenta FROM OACT WHERE " & from_vcCamp & " = '" & Replace(accountValue, "'", "''") & "'"
 
             ' No matching account yields "".
-            z7B2Xg = a9ADf4(vcSql, to_vcQry)
+            ConvertirCuenta = getRSvalue(vcSql, to_vcQry)
         Catch ex As Exception
 
         End Try

@@ -110,8 +110,8 @@ Partial Public Class FuncionesB1
         Catch ex As Exception
             Utilitario.Util_Log.Escribir_Log("VincularCampo , Error: " & ex.Message.ToString(), "FuncionesB1")
         Finally
-            Zq06Mp(oAux)
-            Zq06Mp(oUserFields)
+            LiberarObjeto(oAux)
+            LiberarObjeto(oUserFields)
         End Try
     End Sub
 

@@ -25,7 +25,7 @@ Partial Public Class FuncionesB1
     '       -   ningún valor
     '
     '********************************************************************************
-    Public Sub i4E0Hf(ByVal sItemMatriz As String, ByVal iColumna As Integer, ByVal sValor As String, ByVal sFormUID As String)
+    Public Sub EliminarLineasMatriz(ByVal sItemMatriz As String, ByVal iColumna As Integer, ByVal sValor As String, ByVal sFormUID As String)
         'Declaración de variables
         Dim i As Integer
         Dim Fm As Object
@@ -84,7 +84,7 @@ Partial Public Class FuncionesB1
     '       -   ningún valor
     '
     '********************************************************************************
-    Public Sub Es96Rf(ByVal sFormulario As String, ByVal eTipo As TipoObjeto)
+    Public Sub CerrarFormularios(ByVal sFormulario As String, ByVal eTipo As TipoObjeto)
         'Declaración de variables
         Dim nFormularios As Integer
         Dim i As Integer
@@ -152,7 +152,7 @@ Partial Public Class FuncionesB1
     '       -   False: No está abierto
     '
     '********************************************************************************
-    Public Function Ej4y0W(ByVal sFormulario As String, _
+    Public Function EstaAbierto(ByVal sFormulario As String, _
                                            ByVal eTipo As TipoObjeto, _
                                            Optional ByVal iInstancia As Integer = 1) As Boolean
         'Declaración de variables
@@ -194,7 +194,7 @@ Partial Public Class FuncionesB1
     '       -   Número de formularios activos
     '
     '********************************************************************************
-    Public Function Dm13Fo(ByVal sFormulario As String) As Integer
+    Public Function CuantosHayAbiertos(ByVal sFormulario As String) As Integer
         'Declaración de variables
         Dim i As Integer = 1
         Try
@@ -236,7 +236,7 @@ Partial Public Class FuncionesB1
     '       -   True | False
     '
     '********************************************************************************
-    Public Function Hj9k4L(ByVal sFormID As String, _
+    Public Function GuardarTextoItem(ByVal sFormID As String, _
                            ByVal sItemID As String, _
                            ByVal sTexto As String, _
                   Optional ByVal sColumnID As String = "-1", _
@@ -265,10 +265,10 @@ Partial Public Class FuncionesB1
                     Rc = .Add
                     'Controlar que el alta es correcta
                     If Rc <> 0 Then
-                        Hj9k4L = False
+                        GuardarTextoItem = False
                         Exit Function
                     Else
-                        Hj9k4L = True
+                        GuardarTextoItem = True
                         Exit Function
                     End If
                 End With
@@ -282,19 +282,19 @@ Partial Public Class FuncionesB1
                     Rc = .Update
                     'Controlar que la actualización es correcta
                     If Rc <> 0 Then
-                        Hj9k4L = False
+                        GuardarTextoItem = False
                         Exit Function
                     Else
-                        Hj9k4L = True
+                        GuardarTextoItem = True
                     End If
                 End With
             End If
         Catch ex As Exception
             ' Any exception, including one thrown while getting the business object, is reported
             ' only as False.
-            Hj9k4L = False
+            GuardarTextoItem = False
         Finally
-            Zq06Mp(oC)
+            LiberarObjeto(oC)
         End Try
     End Function
 
@@ -312,7 +312,7 @@ Partial Public Class FuncionesB1
     '       -   No tiene retorno
     '
     '********************************************************************************
-    Public Sub p2LPe7()
+    Public Sub LimpiarBarraEstado()
         Try
 
             ' Empty text with smt_None clears the bar. Errors are ignored.

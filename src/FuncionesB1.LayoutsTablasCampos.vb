@@ -6,7 +6,7 @@ Imports System.Runtime.InteropServices
 Partial Public Class FuncionesB1
 
 
-    Public Sub Dm1s6E(ByVal nombreLayout As String, Optional ByVal actualizarQuery As Boolean = False)
+    Public Sub ImportarLayout(ByVal nombreLayout As String, Optional ByVal actualizarQuery As Boolean = False)
         '=============================================================
         'Objetivo: Agrega los layout a la ruta nueva específica
         'Procedimiento: Se encarga de agregarlos por tabla.
@@ -36,8 +36,8 @@ Partial Public Class FuncionesB1
             If rset.EoF Then
 
                 ' The file is read from StartupPath\carpetaReportes\<nombreLayout>.xml. This is
-                ' the same path i8Q1Nf writes to, but i8Q1Nf names the file by layout code, so
-                ' both routines line up only when the name and the code match.
+                ' the same path ExportarLayout writes to, but ExportarLayout names the file by layout
+                ' code, so both routines line up only when the name and the code match.
                 LayoutXML = DataInterface.GetDataInterfaceFromXMLFile(rutaArchivo)
 
                 Layout = DataInterface.AddReportLayout(LayoutXML)
@@ -52,7 +52,7 @@ Partial Public Class FuncionesB1
 
             End If
 
-            Zq06Mp(rset)
+            LiberarObjeto(rset)
             rset = Nothing
 
             Marshal.ReleaseComObject(SDMClientService)
@@ -68,18 +68,18 @@ Partial Public Class FuncionesB1
             If actualizarQuery Then
                 Dim consulta As String =
                     "UPDATE rdoc SET RDOC.QString = OUQR.QString FROM RDOC INNER JOIN OUQR ON RDOC.DocName = OUQR.QName WHERE DocName = '" & Replace(nombreLayout, "'", "''") & "'"
-                Dim resultado As Object = i9ERs8(consulta)
-                Zq06Mp(resultado)
+                Dim resultado As Object = getRS(consulta)
+                LiberarObjeto(resultado)
             End If
 
         Catch ex As Exception
-            Utilitario.Util_Log.Escribir_Log("Dm1s6E , Layout: " & nombreLayout & " - Error: " & ex.Message.ToString(), "FuncionesB1")
+            Utilitario.Util_Log.Escribir_Log("ImportarLayout , Layout: " & nombreLayout & " - Error: " & ex.Message.ToString(), "FuncionesB1")
         End Try
 
 
     End Sub
 
-    Public Sub i8Q1Nf(ByVal codigoLayout As String)
+    Public Sub ExportarLayout(ByVal codigoLayout As String)
         '' =============================================================
         ''  Objetivo: Obtiene un layout específico y crea su archivo .xml en el Workspace
         ''  Procedimiento: Se envia el código del layout como parámetro y este se crea en la carpeta Workspace
@@ -110,19 +110,19 @@ Partial Public Class FuncionesB1
 
             strLayout.ToXMLFile(rutaArchivo)
 
-            Zq06Mp(strLayout)
-            Zq06Mp(LayoutParams)
-            Zq06Mp(DataInterface)
-            Zq06Mp(SDMClientService)
+            LiberarObjeto(strLayout)
+            LiberarObjeto(LayoutParams)
+            LiberarObjeto(DataInterface)
+            LiberarObjeto(SDMClientService)
 
         Catch ex As Exception
-            Utilitario.Util_Log.Escribir_Log("i8Q1Nf , Layout: " & codigoLayout & " - Error: " & ex.Message.ToString(), "FuncionesB1")
+            Utilitario.Util_Log.Escribir_Log("ExportarLayout , Layout: " & codigoLayout & " - Error: " & ex.Message.ToString(), "FuncionesB1")
         End Try
 
 
     End Sub
 
-    Public Sub s4J6Lx(ByVal nombreTabla As String, ByVal descripcionTabla As String, ByVal tipoTabla As Object)
+    Public Sub CreaTablaUsuario(ByVal nombreTabla As String, ByVal descripcionTabla As String, ByVal tipoTabla As Object)
         '' =============================================================
         ''  Objetivo: Crea las tablas de usuario.
         ''  Procedimiento: Se envia el código y el nombre  de la tabla
@@ -161,10 +161,10 @@ Partial Public Class FuncionesB1
                                                                     SAPbouiCOM.BoMessageTime.bmt_Short,
                                                                     SAPbouiCOM.BoStatusBarMessageType.smt_Success)
                 End If
-                Zq06Mp(tablaNueva)
+                LiberarObjeto(tablaNueva)
             End If
 
-            Zq06Mp(tablasUsuario)
+            LiberarObjeto(tablasUsuario)
 
 
         Catch ex As Exception
@@ -172,7 +172,7 @@ Partial Public Class FuncionesB1
         End Try
     End Sub
 
-    Public Sub Dx87Zf(ByVal nombreTabla As String, ByVal nombreCampo As String, ByVal descripcionCampo As String,
+    Public Sub CreaCampoUsuario(ByVal nombreTabla As String, ByVal nombreCampo As String, ByVal descripcionCampo As String,
                       ByVal tipoCampo As Object, ByVal subTipoCampo As Object, ByVal obligatorio As Object,
                       Optional ByVal valoresValidos() As String = Nothing, Optional ByVal descripcionesValidas() As String = Nothing,
                       Optional ByVal valorDefecto As String = "", Optional ByVal tablaVinculada As String = "")

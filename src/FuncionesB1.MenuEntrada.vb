@@ -8,7 +8,7 @@ Partial Public Class FuncionesB1
     ''' If Item throws, for example on a missing parent id, the Catch logs the error and no entry is
     ''' added. A position of -1 means append.
     ''' </summary>
-    Public Sub k0R7Lg(ByVal menuUid As String, ByVal caption As String, ByVal mainMenu As String, Optional ByVal subMenu1 As String = "", Optional ByVal subMenu2 As String = "", Optional ByVal subMenu3 As String = "", Optional ByVal position As Integer = -1)
+    Public Sub AddMenuEntry(ByVal menuUid As String, ByVal caption As String, ByVal mainMenu As String, Optional ByVal subMenu1 As String = "", Optional ByVal subMenu2 As String = "", Optional ByVal subMenu3 As String = "", Optional ByVal position As Integer = -1)
         Try
             ' The deepest non-empty submenu picks the level; subMenu3 also needs subMenu1 and
             ' subMenu2, because each path walks every parent by id.
@@ -49,7 +49,7 @@ Partial Public Class FuncionesB1
                 fPappl.Menus.Item(mainMenu).SubMenus.Add(menuUid, caption, SAPbouiCOM.BoMenuType.mt_STRING, position)
             End If
         Catch ex As Exception
-            Utilitario.Util_Log.Escribir_Log("k0R7Lg , Menu: " & menuUid & " - Error: " & ex.Message.ToString(), "FuncionesB1")
+            Utilitario.Util_Log.Escribir_Log("AddMenuEntry , Menu: " & menuUid & " - Error: " & ex.Message.ToString(), "FuncionesB1")
         End Try
 
     End Sub

@@ -7,7 +7,7 @@ Partial Public Class FuncionesB1
     ''' The deepest non-empty name picks the level, and subSubMenu is tested first, so a deeper name
     ''' also needs every name above it.
     ''' </summary>
-    Public Sub Fz1m4T(ByVal menuCaption As String, ByVal menuUid As String, Optional ByVal parentMenu As String = "", Optional ByVal subMenu As String = "", Optional ByVal subSubMenu As String = "", Optional ByVal imageFile As String = "", Optional ByVal position As Integer = -1)
+    Public Sub AddMenuPopup(ByVal menuCaption As String, ByVal menuUid As String, Optional ByVal parentMenu As String = "", Optional ByVal subMenu As String = "", Optional ByVal subSubMenu As String = "", Optional ByVal imageFile As String = "", Optional ByVal position As Integer = -1)
         Try
             ' An empty imageFile stays empty; only the default branch uses the image.
             If imageFile <> "" Then
@@ -53,7 +53,7 @@ Partial Public Class FuncionesB1
                 fPappl.Menus.Item("43520").SubMenus.Item(menuUid).Image = imageFile
             End If
         Catch ex As Exception
-            Utilitario.Util_Log.Escribir_Log("Fz1m4T , Menu: " & menuUid & " - Error: " & ex.Message.ToString(), "FuncionesB1")
+            Utilitario.Util_Log.Escribir_Log("AddMenuPopup , Menu: " & menuUid & " - Error: " & ex.Message.ToString(), "FuncionesB1")
         End Try
     End Sub
 

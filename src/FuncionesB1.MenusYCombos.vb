@@ -3,7 +3,7 @@ Partial Public Class FuncionesB1
     ''' <summary>
     ''' Any exception is swallowed, so callers get no sign of failure.
     ''' </summary>
-    Public Sub p6HGj5(ByVal menuUid As String)
+    Public Sub RemoveMenu(ByVal menuUid As String)
         Try
             fPappl.Menus.Remove(fPappl.Menus.Item(menuUid))
         Catch ex As Exception
@@ -11,7 +11,7 @@ Partial Public Class FuncionesB1
         End Try
     End Sub
 
-    Public Sub Ny56Xs(ByVal tableName As String)
+    Public Sub OpenUserTable(ByVal tableName As String)
         Try
             ' The first menu in this ID range whose caption starts with tableName is opened. It is
             ' a prefix match, so a shorter name can open a longer table's menu.
@@ -32,7 +32,7 @@ Partial Public Class FuncionesB1
         Return result
     End Function
 
-    Public Sub Hk5x0W(ByVal formUid As String, ByVal itemUid As String, ByVal query As String, Optional ByVal addBlank As Boolean = False)
+    Public Sub FillFormCombo(ByVal formUid As String, ByVal itemUid As String, ByVal query As String, Optional ByVal addBlank As Boolean = False)
         Try
             Dim counter As Integer = 0
             Dim oCombo As Object
@@ -41,7 +41,7 @@ Partial Public Class FuncionesB1
 
             oForm = fPappl.Forms.Item(formUid)
             oCombo = oForm.Items.Item(itemUid).Specific
-            s2L6Ya(oCombo, query, addBlank)
+            FillCombo(oCombo, query, addBlank)
         Catch ex As Exception
 
         End Try
@@ -50,7 +50,7 @@ Partial Public Class FuncionesB1
     ''' <summary>
     ''' Fills the combo in one grid cell, chosen by column and row.
     ''' </summary>
-    Public Sub Rj96Gq(ByVal formUid As String, ByVal gridUid As String, ByVal columnUid As String, ByVal row As Integer, ByVal query As String, Optional ByVal addBlank As Boolean = False)
+    Public Sub FillGridCombo(ByVal formUid As String, ByVal gridUid As String, ByVal columnUid As String, ByVal row As Integer, ByVal query As String, Optional ByVal addBlank As Boolean = False)
         Try
             Dim oCell As Object
             Dim text As String = Nothing
@@ -63,14 +63,14 @@ Partial Public Class FuncionesB1
             oColumn = oGrid.Columns.Item(columnUid)
             oCell = oColumn.Cells.Item(row).Specific
 
-            s2L6Ya(oCell, query, addBlank)
+            FillCombo(oCell, query, addBlank)
 
         Catch ex As Exception
 
         End Try
     End Sub
 
-    Public Sub s2L6Ya(ByVal combo As Object, ByVal query As String, Optional ByVal addBlank As Boolean = False)
+    Public Sub FillCombo(ByVal combo As Object, ByVal query As String, Optional ByVal addBlank As Boolean = False)
         Try
             Dim firstValue As String = Nothing
             Dim oRecordset As Object
@@ -111,7 +111,7 @@ Partial Public Class FuncionesB1
             Else
                 firstValue = "Definir nuevo"
             End If
-            Zq06Mp(oRecordset)
+            LiberarObjeto(oRecordset)
         Catch ex As Exception
 
         End Try

@@ -24,7 +24,7 @@ Partial Public Class FuncionesB1
             End If
 
             ' This runs whether or not Add returned an error code.
-            Zq06Mp(oItem)
+            LiberarObjeto(oItem)
         Catch ex As Exception
             Utilitario.Util_Log.Escribir_Log("createQuery , Error: " & ex.Message.ToString(), "FuncionesB1")
         End Try
@@ -41,7 +41,7 @@ Partial Public Class FuncionesB1
                 Category.Name = QueryCategoryName
                 Category.Permissions = permisos
                 Category.Add()
-                Zq06Mp(Category)
+                LiberarObjeto(Category)
             End If
         Catch ex As Exception
             Utilitario.Util_Log.Escribir_Log("createQueryCategory , Error: " & ex.Message.ToString(), "FuncionesB1")
@@ -60,7 +60,7 @@ Partial Public Class FuncionesB1
                 Category.Name = QueryCategoryName
                 Category.Permissions = permisos
                 Category.Add()
-                Zq06Mp(Category)
+                LiberarObjeto(Category)
             End If
         Catch ex As Exception
             Utilitario.Util_Log.Escribir_Log("createQueryCategory , Error: " & ex.Message.ToString(), "FuncionesB1")
@@ -85,7 +85,7 @@ Partial Public Class FuncionesB1
                 ok = False
             End If
 
-            Zq06Mp(oFormSearch)
+            LiberarObjeto(oFormSearch)
 
             ' A new object is used so that the added record does not carry over the key or values
             ' of the one just loaded.
@@ -125,7 +125,7 @@ Partial Public Class FuncionesB1
                     ' caller.
                     fCompany.GetLastError(errcode, descrip)
                 End If
-                Zq06Mp(oFormSearch)
+                LiberarObjeto(oFormSearch)
             End If
 
             salida = True

@@ -29,7 +29,7 @@ Partial Public Class FuncionesB1
     End Sub
 
 #Region "Dispose objetos"
-    Public Sub Zq06Mp(objeto As Object)
+    Public Sub LiberarObjeto(objeto As Object)
         Try
             Runtime.InteropServices.Marshal.ReleaseComObject(objeto)
             objeto = Nothing
@@ -45,21 +45,21 @@ Partial Public Class FuncionesB1
     ''' version is older, meaning the structure must be built or updated. Returns True when the
     ''' stored version is equal or newer.
     ''' </summary>
-    Public Function d7Y6Zc(ByVal addon As String, ByVal versionAddon As String) As Boolean
+    Public Function ValidarVersion(ByVal addon As String, ByVal versionAddon As String) As Boolean
         Dim resultado As Boolean = False
         Try
             'Validamos inexistencia de la tabla para crearla
             If Not checkCampoBD("@SS_SETUP", "SS_VERS") Then
-                s4J6Lx("SS_SETUP", "Setup de AddOn's de WELREVEX", BoUTBTableType.bott_NoObject) ' Creamos la tabla de setup si no existe
+                CreaTablaUsuario("SS_SETUP", "Setup de AddOn's de WELREVEX", BoUTBTableType.bott_NoObject) ' Creamos la tabla de setup si no existe
             Else
                 ' Recuperar la versión actual si ya esta instalado
                 Dim rstEstructuras As Object
                 ' HANA needs double-quoted identifiers, while SQL Server uses brackets. Single
                 ' quotes in the add-on name are doubled so they stay inside the literal.
                 If fCompany.DbServerType = BoDataServerTypes.dst_HANADB Then
-                    rstEstructuras = i9ERs8("SELECT * FROM ""@SS_SETUP"" WHERE ""U_SS_ADDN"" = '" & Replace(addon, "'", "''") & "' ORDER BY ""U_SS_VERS"" DESC")
+                    rstEstructuras = getRS("SELECT * FROM ""@SS_SETUP"" WHERE ""U_SS_ADDN"" = '" & Replace(addon, "'", "''") & "' ORDER BY ""U_SS_VERS"" DESC")
                 Else
-                    rstEstructuras = i9ERs8("SELECT * FROM [@SS_SETUP] WHERE U_SS_ADDN = '" & Replace(addon, "'", "''") & "' ORDER BY U_SS_VERS DESC")
+                    rstEstructuras = getRS("SELECT * FROM [@SS_SETUP] WHERE U_SS_ADDN = '" & Replace(addon, "'", "''") & "' ORDER BY U_SS_VERS DESC")
                 End If
 
                 ' Because rows are ordered by version descending, the first row holds the highest
@@ -80,7 +80,7 @@ Partial Public Class FuncionesB1
                         resultado = True
                     End If
                 End If
-                Zq06Mp(rstEstructuras)
+                LiberarObjeto(rstEstructuras)
             End If
 
         Catch ex As Exception
@@ -93,10 +93,10 @@ Partial Public Class FuncionesB1
         Return resultado
     End Function
 
-    Public Sub b1DFy2()
+    Public Sub CreaTablaSetup()
         Try
             If Not checkCampoBD("@SS_SETUP", "SS_VERS") Then
-                s4J6Lx("SS_SETUP", "Setup de AddOn's de EvtaRen", BoUTBTableType.bott_NoObject) ' Creamos la tabla de setup si no existe
+                CreaTablaUsuario("SS_SETUP", "Setup de AddOn's de EvtaRen", BoUTBTableType.bott_NoObject) ' Creamos la tabla de setup si no existe
             End If
         Catch ex As Exception
             If mostrarMensajesError = True Then
@@ -105,15 +105,15 @@ Partial Public Class FuncionesB1
         End Try
     End Sub
 
-    Public Sub Ec1e5R(addon As String, versionAddon As String)
+    Public Sub RegistrarVersion(addon As String, versionAddon As String)
         Dim codigoError As Integer = 0
         Dim mensajeError As String = ""
         Dim tablaSetup As Object
 
         Try
             tablaSetup = fCompany.UserTables.Item("SS_SETUP")
-            tablaSetup.Code = Wm4d7D("Code", "@SS_SETUP", "", 1)
-            tablaSetup.Name = Wm4d7D("Code", "@SS_SETUP", "", 1)
+            tablaSetup.Code = SiguienteCodigo("Code", "@SS_SETUP", "", 1)
+            tablaSetup.Name = SiguienteCodigo("Code", "@SS_SETUP", "", 1)
             tablaSetup.UserFields.Fields.Item("U_SS_ADDN").Value = addon.ToString()
             tablaSetup.UserFields.Fields.Item("U_SS_VERS").Value = versionAddon.ToString()
             Dim consulta As String = ""
@@ -124,7 +124,7 @@ Partial Public Class FuncionesB1
             Else
                 consulta = "SELECT TOP 1  U_SS_LICEN FROM ""@SS_SETUP"" WHERE U_SS_ADDN = '" & Replace(addon, "'", "''") & "' ORDER BY Code DESC"
             End If
-            Dim licencia As String = a9ADf4(consulta, "U_SS_LICEN", "").ToString()
+            Dim licencia As String = getRSvalue(consulta, "U_SS_LICEN", "").ToString()
             If licencia <> "" Then
                 tablaSetup.UserFields.Fields.Item("U_SS_LICEN").Value = licencia.ToString()
             End If
@@ -151,7 +151,7 @@ Partial Public Class FuncionesB1
     ''' </summary>
     ''' <param name="nombreFormulario">Menu a reemplazar</param>
     ''' <remarks></remarks>
-    Public Sub p6K7Nc(nombreFormulario As String, Optional cerrar As Boolean = False)
+    Public Sub CargarFormulario(nombreFormulario As String, Optional cerrar As Boolean = False)
         Try
             If cerrar = True Then
                 ' With cerrar set, nothing is loaded and the already-open form with this ID is
@@ -175,7 +175,7 @@ Partial Public Class FuncionesB1
                 fPappl.StatusBar.SetText(ex.Message, SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Warning)
             End If
             ' On a load failure, any partly created form with this ID is closed.
-            If Ej4y0W(nombreFormulario, TipoObjeto.Usuario) Then fPappl.Forms.Item(nombreFormulario).Close()
+            If EstaAbierto(nombreFormulario, TipoObjeto.Usuario) Then fPappl.Forms.Item(nombreFormulario).Close()
         End Try
     End Sub
 

@@ -14,24 +14,24 @@ Public Class ClienteTests
 
     <Fact>
     Public Sub J18_FormsLoadedFoundCountedAndClosed()
-        F.p6K7Nc("PRUEBA")
+        F.CargarFormulario("PRUEBA")
         Dim formulario As SAPbouiCOM.Form = A.Aplicacion.Forms.Item("PRUEBA")
         Cargar("PRUEBA2", "PRUEBA")
-        Assert.Equal(2, F.Dm13Fo("PRUEBA"))
-        Assert.True(F.Ej4y0W("PRUEBA", FuncionesB1.TipoObjeto.Standard, 2))
-        Assert.False(F.Ej4y0W("PRUEBA", FuncionesB1.TipoObjeto.Standard, 3))
-        Assert.True(F.Ej4y0W("PRUEBA2", FuncionesB1.TipoObjeto.Usuario))
+        Assert.Equal(2, F.CuantosHayAbiertos("PRUEBA"))
+        Assert.True(F.EstaAbierto("PRUEBA", FuncionesB1.TipoObjeto.Standard, 2))
+        Assert.False(F.EstaAbierto("PRUEBA", FuncionesB1.TipoObjeto.Standard, 3))
+        Assert.True(F.EstaAbierto("PRUEBA2", FuncionesB1.TipoObjeto.Usuario))
         Dim evento As New ItemEvent With {.FormUID = "PRUEBA", .ItemUID = "txtCod"}
-        Assert.Same(formulario, F.Wr26Nd(evento))
-        Assert.Same(formulario.Items.Item("txtCod"), F.a3EGo8(evento))
-        Assert.Equal("PRUEBA2", F.Wm42Fg().UniqueID)
+        Assert.Same(formulario, F.GetEventForm(evento))
+        Assert.Same(formulario.Items.Item("txtCod"), F.GetEventItem(evento))
+        Assert.Equal("PRUEBA2", F.GetActiveForm().UniqueID)
         Dim uid As String = Nothing, cuenta As Integer
-        Assert.Equal("PRUEBA", F.s8L3Az(uid, cuenta))
+        Assert.Equal("PRUEBA", F.GetSelectedFormType(uid, cuenta))
         Assert.Equal("PRUEBA2|2", uid & "|" & cuenta)
-        F.p6K7Nc("PRUEBA2", True)
-        F.p6K7Nc("PRUEBA2", True)
-        F.p6K7Nc("NOHAY")
-        Assert.Equal(1, F.Dm13Fo("PRUEBA"))
+        F.CargarFormulario("PRUEBA2", True)
+        F.CargarFormulario("PRUEBA2", True)
+        F.CargarFormulario("NOHAY")
+        Assert.Equal(1, F.CuantosHayAbiertos("PRUEBA"))
     End Sub
 
     <Fact>
@@ -39,11 +39,11 @@ Public Class ClienteTests
         Cargar("C1", "CIERRE").Mode = BoFormMode.fm_UPDATE_MODE
         Cargar("C2", "CIERRE")
         Cargar("C3", "OTRO")
-        F.Es96Rf("CIERRE", FuncionesB1.TipoObjeto.Standard)
-        Assert.Equal(0, F.Dm13Fo("CIERRE"))
-        Assert.True(F.Ej4y0W("C3", FuncionesB1.TipoObjeto.Usuario))
-        F.Es96Rf("C3", FuncionesB1.TipoObjeto.Usuario)
-        Assert.False(F.Ej4y0W("C3", FuncionesB1.TipoObjeto.Usuario))
+        F.CerrarFormularios("CIERRE", FuncionesB1.TipoObjeto.Standard)
+        Assert.Equal(0, F.CuantosHayAbiertos("CIERRE"))
+        Assert.True(F.EstaAbierto("C3", FuncionesB1.TipoObjeto.Usuario))
+        F.CerrarFormularios("C3", FuncionesB1.TipoObjeto.Usuario)
+        Assert.False(F.EstaAbierto("C3", FuncionesB1.TipoObjeto.Usuario))
     End Sub
 
     <Fact>
@@ -79,7 +79,7 @@ Public Class ClienteTests
         tabla.Rows.Add("1", "A")
         tabla.Rows.Add("2", "B")
         tabla.Rows.Add("3", "A ")
-        F.i4E0Hf("grdLin", 1, "A", "GRID")
+        F.EliminarLineasMatriz("grdLin", 1, "A", "GRID")
         Assert.Equal(1, tabla.Rows.Count)
         Assert.Equal("2", tabla.GetValue("Cod", 0))
     End Sub
@@ -90,14 +90,14 @@ Public Class ClienteTests
         Dim formulario As SAPbouiCOM.Form = Cargar("COMBO", "COMBO")
         Dim combo As SAPbouiCOM.Specific = formulario.Items.Item("cmbTipo").Specific
         Dim valores = Function(c As SAPbouiCOM.Specific) String.Join(",", Enumerable.Range(0, c.ValidValues.Count).Select(Function(i) c.ValidValues.Item(i).Value & "=" & c.ValidValues.Item(i).Description))
-        F.Hk5x0W("COMBO", "cmbTipo", "SELECT AbsEntry, BankCode FROM ODSC ORDER BY AbsEntry", True)
+        F.FillFormCombo("COMBO", "cmbTipo", "SELECT AbsEntry, BankCode FROM ODSC ORDER BY AbsEntry", True)
         Assert.Equal("=,1=B1,2=B2", valores(combo))
-        Assert.Equal("ninguno", F.Cp65Df(combo, True, "ninguno"))
+        Assert.Equal("ninguno", F.GetComboValue(combo, True, "ninguno"))
         combo.Select("2")
-        Assert.Equal("2|B2", F.Cp65Df(combo) & "|" & F.Cp65Df(combo, False))
-        F.s2L6Ya(combo, "SELECT BankCode FROM ODSC ORDER BY AbsEntry")
+        Assert.Equal("2|B2", F.GetComboValue(combo) & "|" & F.GetComboValue(combo, False))
+        F.FillCombo(combo, "SELECT BankCode FROM ODSC ORDER BY AbsEntry")
         Assert.Equal("B1=B1,B2=B2", valores(combo))
-        F.Rj96Gq("COMBO", "grdLin", "Col", 3, "SELECT AbsEntry FROM ODSC ORDER BY AbsEntry")
+        F.FillGridCombo("COMBO", "grdLin", "Col", 3, "SELECT AbsEntry FROM ODSC ORDER BY AbsEntry")
         Assert.Equal("1=1,2=2", valores(formulario.Items.Item("grdLin").Specific.Columns.Item("Col").Cells.Item(3).Specific))
     End Sub
 
@@ -109,47 +109,47 @@ Public Class ClienteTests
         seleccion.Rows.Add("C001", "Cliente")
         Dim evento As New ChooseFromListEvent With {.FormUID = "CFL", .ItemUID = "txtCod", .ChooseFromListUID = "CFL1", .SelectedObjects = seleccion}
         Assert.Same(seleccion, F.ObtenerSeleccionCFL(evento, formulario))
-        F.Hk12Rx(evento)
+        F.AsignarSeleccionCFL(evento)
         Assert.Equal("C001", formulario.Items.Item("txtCod").Specific.String)
-        F.Hk12Rx(evento, "CardName")
+        F.AsignarSeleccionCFL(evento, "CardName")
         Assert.Equal("Cliente", formulario.Items.Item("txtCod").Specific.String)
     End Sub
 
     <Fact>
     Public Sub J24_MenusAddedReplacedRemovedAndOpened()
         Dim menus As SAPbouiCOM.Menus = A.Aplicacion.Menus
-        F.Fz1m4T("Mi Add-On", "MIADDON", imageFile:="logo.png")
-        F.Fz1m4T("Mi Add-On 2", "MIADDON", imageFile:="logo.png")
+        F.AddMenuPopup("Mi Add-On", "MIADDON", imageFile:="logo.png")
+        F.AddMenuPopup("Mi Add-On 2", "MIADDON", imageFile:="logo.png")
         Assert.Equal("Mi Add-On 2|1", menus.Item("MIADDON").String & "|" & menus.Item("43520").SubMenus.Count)
         Assert.EndsWith("\Forms\logo.png", menus.Item("MIADDON").Image)
-        F.Fz1m4T("Sub", "MISUB", "MIADDON")
-        F.Fz1m4T("SubSub", "MISUBSUB", "43520", "MIADDON", "MISUB")
-        F.k0R7Lg("MIOPC1", "Opción 1", "43520", "MIADDON", "MISUB", "MISUBSUB")
-        F.k0R7Lg("MIOPC2", "Opción 2", "MIADDON")
-        F.k0R7Lg("MIOPC0", "Opción 0", "MIADDON", position:=0)
+        F.AddMenuPopup("Sub", "MISUB", "MIADDON")
+        F.AddMenuPopup("SubSub", "MISUBSUB", "43520", "MIADDON", "MISUB")
+        F.AddMenuEntry("MIOPC1", "Opción 1", "43520", "MIADDON", "MISUB", "MISUBSUB")
+        F.AddMenuEntry("MIOPC2", "Opción 2", "MIADDON")
+        F.AddMenuEntry("MIOPC0", "Opción 0", "MIADDON", position:=0)
         Assert.Equal("MIOPC0,MISUB,MIOPC2", String.Join(",", Enumerable.Range(0, 3).Select(Function(i) menus.Item("MIADDON").SubMenus.Item(i).UID)))
         Assert.True(menus.Item("MISUBSUB").SubMenus.Exists("MIOPC1"))
-        F.p6HGj5("MIOPC1")
+        F.RemoveMenu("MIOPC1")
         Assert.False(menus.Exists("MIOPC1"))
-        F.s4J6Lx("BAR_RUTAS", "Rutas de reparto", SAPbobsCOM.BoUTBTableType.bott_NoObject)
-        F.s4J6Lx("BAR_ZONAS", "Zonas de reparto", SAPbobsCOM.BoUTBTableType.bott_NoObject)
-        F.Ny56Xs("BAR_ZONAS")
+        F.CreaTablaUsuario("BAR_RUTAS", "Rutas de reparto", SAPbobsCOM.BoUTBTableType.bott_NoObject)
+        F.CreaTablaUsuario("BAR_ZONAS", "Zonas de reparto", SAPbobsCOM.BoUTBTableType.bott_NoObject)
+        F.OpenUserTable("BAR_ZONAS")
         Assert.Equal("51202|BAR_ZONAS - Zonas de reparto", A.Aplicacion.ActivatedMenu & "|" & menus.Item("51202").String)
         A.Aplicacion.ActivatedMenu = Nothing
-        F.Ny56Xs("BAR_NADA")
+        F.OpenUserTable("BAR_NADA")
         Assert.Null(A.Aplicacion.ActivatedMenu)
     End Sub
 
     <Fact>
     Public Sub J25_StatusBarClearedLanguageAndYesNoQuestion()
         A.Aplicacion.StatusBar.SetText("algo")
-        F.p2LPe7()
+        F.LimpiarBarraEstado()
         Assert.Equal("", A.Aplicacion.StatusBar.Text)
-        Assert.False(F.w7KAt6())
-        Assert.Equal(2, F.p6GKz8("¿Seguro?", 2))
+        Assert.False(F.IsSpanish())
+        Assert.Equal(2, F.AskYesNo("¿Seguro?", 2))
         Assert.Equal("¿Seguro?", A.Aplicacion.LastMessage)
         A.Aplicacion.Language = BoLanguages.ln_Spanish_La
-        Assert.True(F.w7KAt6())
+        Assert.True(F.IsSpanish())
         A.Aplicacion.Language = BoLanguages.ln_English
     End Sub
 End Class

@@ -8,11 +8,11 @@ Public Class ConsultasTests
 
     <Fact>
     Public Sub J13_RecordsetsAndValuesOnThisOrAnotherCompany()
-        Assert.Equal(2, F.i9ERs8("SELECT 1 UNION ALL SELECT 2").RecordCount)
-        Assert.Equal(3, F.Ls4m1J("SELECT 1 UNION ALL SELECT 2 UNION ALL SELECT 3", A.Compania).RecordCount)
-        Assert.Equal("2", F.g2L6Yc("SELECT 2 AS M", "M", A.Compania))
-        Assert.Equal("def", F.g2L6Yc("SELECT NULL AS M", "M", A.Compania, "def"))
-        Assert.Equal("def", F.g2L6Yc("SELECT M FROM nada", "M", A.Compania, "def"))
+        Assert.Equal(2, F.getRS("SELECT 1 UNION ALL SELECT 2").RecordCount)
+        Assert.Equal(3, F.getRSCompany("SELECT 1 UNION ALL SELECT 2 UNION ALL SELECT 3", A.Compania).RecordCount)
+        Assert.Equal("2", F.getRSvalueCompany("SELECT 2 AS M", "M", A.Compania))
+        Assert.Equal("def", F.getRSvalueCompany("SELECT NULL AS M", "M", A.Compania, "def"))
+        Assert.Equal("def", F.getRSvalueCompany("SELECT M FROM nada", "M", A.Compania, "def"))
     End Sub
 
     <Fact>
@@ -33,18 +33,18 @@ Public Class ConsultasTests
     <Fact>
     Public Sub J15_BankAbsEntryByCode()
         A.Sql("INSERT INTO ODSC (AbsEntry, BankCode) VALUES (7, @p0)", "BCO'7")
-        Assert.Equal(7, F.f1C9Zb("BCO'7"))
-        Assert.Equal(-1, F.f1C9Zb("NADA"))
+        Assert.Equal(7, F.getIdBanco("BCO'7"))
+        Assert.Equal(-1, F.getIdBanco("NADA"))
     End Sub
 
     <Fact>
     Public Sub J16_AccountBetweenCodeNameFormatAndSegmented()
         A.Sql("INSERT INTO OACT (AcctCode, AcctName, FormatCode, Segment_0, Segment_1, Segment_2) VALUES (@p0, @p1, @p2, @p3, @p4, @p5)", "_SYS01", "Caja", "110001", "1", "100", "01")
-        Assert.Equal("Caja", F.z7B2Xg("_SYS01", FuncionesB1.CampoCuenta.AcctCode, FuncionesB1.CampoCuenta.AcctName))
-        Assert.Equal("110001", F.z7B2Xg("Caja", FuncionesB1.CampoCuenta.AcctName, FuncionesB1.CampoCuenta.FormatCode))
-        Assert.Equal("_SYS01", F.z7B2Xg("110001", FuncionesB1.CampoCuenta.FormatCode, FuncionesB1.CampoCuenta.AcctCode))
-        Assert.Equal("_SYS01", F.z7B2Xg("1-100-01", FuncionesB1.CampoCuenta.SegmentedCode, FuncionesB1.CampoCuenta.AcctCode))
-        Assert.Equal("", F.z7B2Xg("999", FuncionesB1.CampoCuenta.AcctCode, FuncionesB1.CampoCuenta.AcctName))
+        Assert.Equal("Caja", F.ConvertirCuenta("_SYS01", FuncionesB1.CampoCuenta.AcctCode, FuncionesB1.CampoCuenta.AcctName))
+        Assert.Equal("110001", F.ConvertirCuenta("Caja", FuncionesB1.CampoCuenta.AcctName, FuncionesB1.CampoCuenta.FormatCode))
+        Assert.Equal("_SYS01", F.ConvertirCuenta("110001", FuncionesB1.CampoCuenta.FormatCode, FuncionesB1.CampoCuenta.AcctCode))
+        Assert.Equal("_SYS01", F.ConvertirCuenta("1-100-01", FuncionesB1.CampoCuenta.SegmentedCode, FuncionesB1.CampoCuenta.AcctCode))
+        Assert.Equal("", F.ConvertirCuenta("999", FuncionesB1.CampoCuenta.AcctCode, FuncionesB1.CampoCuenta.AcctName))
     End Sub
 
     <Fact>
@@ -54,41 +54,41 @@ Public Class ConsultasTests
         Assert.Equal(New Date(2012, 1, 1), fecha)
         F.DateToString(New Date(2024, 3, 5), texto)
         Assert.Equal("20240305", texto)
-        Assert.Equal("{d'2024-03-05'}", FuncionesB1.c3E4Zs(New Date(2024, 3, 5)))
+        Assert.Equal("{d'2024-03-05'}", FuncionesB1.FechaODBC(New Date(2024, 3, 5)))
     End Sub
 
     <Fact>
     Public Sub J26_AnotherCompanyConnectedQueriedAndDisconnected()
         Dim carpeta As String = Path.GetDirectoryName(A.Archivo)
-        Dim otra As Object = F.z6M5Fi(carpeta, "otra", "manager", "clave", Nothing, "", "", 0, "")
+        Dim otra As Object = F.ConnectCompany(carpeta, "otra", "manager", "clave", Nothing, "", "", 0, "")
         Assert.IsType(Of SAPbobsCOM.Company)(otra)
         Assert.True(File.Exists(Path.Combine(carpeta, "otra.db")))
-        Assert.Equal("0", F.g2L6Yc("SELECT COUNT(*) AS N FROM OUTB", "N", otra))
-        F.Yj1c9H(otra)
-        Assert.Equal("def", F.g2L6Yc("SELECT COUNT(*) AS N FROM OUTB", "N", otra, "def"))
-        Assert.IsType(Of String)(F.z6M5Fi(carpeta, "", "manager", "clave", Nothing, "", "", 0, ""))
+        Assert.Equal("0", F.getRSvalueCompany("SELECT COUNT(*) AS N FROM OUTB", "N", otra))
+        F.DisconnectCompany(otra)
+        Assert.Equal("def", F.getRSvalueCompany("SELECT COUNT(*) AS N FROM OUTB", "N", otra, "def"))
+        Assert.IsType(Of String)(F.ConnectCompany(carpeta, "", "manager", "clave", Nothing, "", "", 0, ""))
     End Sub
 
     <Fact>
     Public Sub J27_WorkbookOpenedAndQueriedThroughAPreparedCommand()
         A.Compania.ExcelDocsPath = AppContext.BaseDirectory
-        Dim filas As Object = F.r1KLx3("SELECT Codigo, Nombre FROM [Hoja1$] WHERE Cantidad + 0 = 10 ORDER BY Codigo", "libro.xlsx").Execute()
+        Dim filas As Object = F.PrepareExcelQuery("SELECT Codigo, Nombre FROM [Hoja1$] WHERE Cantidad + 0 = 10 ORDER BY Codigo", "libro.xlsx").Execute()
         Dim leidas As New List(Of String)
         Do Until filas.EOF
             leidas.Add(filas.Fields.Item("Codigo").Value & "|" & filas.Fields.Item(1).Value)
             filas.MoveNext()
         Loop
         Assert.Equal({"A1|Tornillo", "A3|Arandela"}, leidas)
-        Assert.Null(F.Tj63Rc("nada.xlsx", AppContext.BaseDirectory))
+        Assert.Null(F.OpenExcel("nada.xlsx", AppContext.BaseDirectory))
     End Sub
 
     <Fact>
     Public Sub J28_LinesAppendedToLogFiles()
         Dim carpeta As String = Path.GetDirectoryName(A.Archivo)
-        Assert.True(F.t4NXw5("uno" & vbLf, "prueba", carpeta))
-        Assert.True(F.t4NXw5("dos" & vbLf, "prueba", carpeta))
+        Assert.True(F.WriteLog("uno" & vbLf, "prueba", carpeta))
+        Assert.True(F.WriteLog("dos" & vbLf, "prueba", carpeta))
         Assert.Matches("^.+, uno\n.+, dos\n$", File.ReadAllText(Path.Combine(carpeta, "prueba.txt")))
-        F.t4NXw5("tres", "prueba")
+        F.WriteLog("tres", "prueba")
         Utilitario.Util_Log.Escribir_Log("cuatro", "prueba")
         Assert.Matches(", tres[^\n]+, cuatro\n$", File.ReadAllText(Path.Combine("Logs", "prueba.txt")))
     End Sub

@@ -8,49 +8,49 @@ Public Class EstructuraTests
 
     Private Sub Campos(ByVal tabla As String, ByVal ParamArray nombres() As String)
         For Each nombre As String In nombres
-            F.Dx87Zf(tabla, nombre, nombre, BoFieldTypes.db_Alpha, BoFldSubTypes.st_None, BoYesNoEnum.tNO)
+            F.CreaCampoUsuario(tabla, nombre, nombre, BoFieldTypes.db_Alpha, BoFldSubTypes.st_None, BoYesNoEnum.tNO)
         Next
     End Sub
 
     <Fact>
     Public Sub J2_SetupTableThenVersionRows()
-        F.b1DFy2()
+        F.CreaTablaSetup()
         Assert.Equal(1L, A.Sql("SELECT COUNT(*) FROM OUTB WHERE TableName = @p0", "SS_SETUP"))
-        Assert.False(F.d7Y6Zc("ADDON", "20240101"))
+        Assert.False(F.ValidarVersion("ADDON", "20240101"))
         Campos("@SS_SETUP", "SS_ADDN", "SS_VERS", "SS_LICEN")
-        Assert.False(F.d7Y6Zc("ADDON", "20240101"))
+        Assert.False(F.ValidarVersion("ADDON", "20240101"))
         Assert.StartsWith("Se creará la estructura", A.Aplicacion.LastMessage)
-        F.Ec1e5R("ADDON", "20240101")
+        F.RegistrarVersion("ADDON", "20240101")
         Assert.Equal("ADDON  Configuracion previa Ingresada", A.Aplicacion.StatusBar.Text)
-        Assert.True(F.d7Y6Zc("ADDON", "20240101"))
+        Assert.True(F.ValidarVersion("ADDON", "20240101"))
     End Sub
 
     <Fact>
     Public Sub J2_OlderNewerVersionsAndTheLicenceCarriedForward()
-        F.s4J6Lx("SS_SETUP", "Setup", BoUTBTableType.bott_NoObject)
+        F.CreaTablaUsuario("SS_SETUP", "Setup", BoUTBTableType.bott_NoObject)
         Campos("@SS_SETUP", "SS_ADDN", "SS_VERS", "SS_LICEN")
-        F.Ec1e5R("OTRO", "20240101")
+        F.RegistrarVersion("OTRO", "20240101")
         A.Sql("UPDATE ""@SS_SETUP"" SET U_SS_LICEN = @p0 WHERE U_SS_ADDN = @p1", "LIC-9", "OTRO")
-        F.Ec1e5R("OTRO", "20240301")
+        F.RegistrarVersion("OTRO", "20240301")
         Assert.Equal("LIC-9", A.Sql("SELECT U_SS_LICEN FROM ""@SS_SETUP"" WHERE U_SS_ADDN = @p0 AND U_SS_VERS = @p1", "OTRO", "20240301"))
-        Assert.False(F.d7Y6Zc("OTRO", "20250101"))
+        Assert.False(F.ValidarVersion("OTRO", "20250101"))
         Assert.StartsWith("Se actualizará la estructura de datos para el Add-On OTRO de versión 20240301 a 20250101", A.Aplicacion.LastMessage)
-        Assert.True(F.d7Y6Zc("OTRO", "20230101"))
+        Assert.True(F.ValidarVersion("OTRO", "20230101"))
         Assert.StartsWith("Se detectó una versión del Add-On OTRO más avanzada (20240301)", A.Aplicacion.LastMessage)
     End Sub
 
     <Fact>
     Public Sub J3_UserTableCreatedOnce()
-        F.s4J6Lx("TBL3", "Tabla tres", BoUTBTableType.bott_NoObject)
-        F.s4J6Lx("TBL3", "Tabla tres", BoUTBTableType.bott_NoObject)
+        F.CreaTablaUsuario("TBL3", "Tabla tres", BoUTBTableType.bott_NoObject)
+        F.CreaTablaUsuario("TBL3", "Tabla tres", BoUTBTableType.bott_NoObject)
         Assert.Equal(1L, A.Sql("SELECT COUNT(*) FROM OUTB WHERE TableName = @p0 AND Descr = @p1", "TBL3", "Tabla tres"))
         Assert.Equal(0L, A.Sql("SELECT COUNT(*) FROM ""@TBL3"""))
     End Sub
 
     <Fact>
     Public Sub J4_UserFieldWithValidValuesDefaultAndMandatory()
-        F.s4J6Lx("TBL4", "Tabla", BoUTBTableType.bott_NoObject)
-        F.Dx87Zf("@TBL4", "COLOR", "Color", BoFieldTypes.db_Alpha, BoFldSubTypes.st_None, BoYesNoEnum.tYES, {"R", "G"}, {"Rojo", "Verde"}, "G")
+        F.CreaTablaUsuario("TBL4", "Tabla", BoUTBTableType.bott_NoObject)
+        F.CreaCampoUsuario("@TBL4", "COLOR", "Color", BoFieldTypes.db_Alpha, BoFldSubTypes.st_None, BoYesNoEnum.tYES, {"R", "G"}, {"Rojo", "Verde"}, "G")
         Assert.Equal("Color|G|1", A.Sql("SELECT Descr || '|' || Dflt || '|' || Mandatory FROM CUFD WHERE TableID = @p0 AND AliasID = @p1", "@TBL4", "COLOR"))
         Assert.Equal("R=Rojo,G=Verde", A.Sql("SELECT group_concat(FldValue || '=' || Descr) FROM (SELECT * FROM UFD1 WHERE TableID = @p0 ORDER BY IndexID)", "@TBL4"))
         Assert.Null(A.Sql("INSERT INTO ""@TBL4"" (Code, U_COLOR) VALUES (@p0, @p1)", "1", "R"))
@@ -58,26 +58,26 @@ Public Class EstructuraTests
 
     <Fact>
     Public Sub J4_ValuesWithoutDescriptionsLinkedTableSubtypesExistingAndMissingTable()
-        F.s4J6Lx("TBL5", "Tabla", BoUTBTableType.bott_NoObject)
-        F.Dx87Zf("@TBL5", "TALLA", "Talla", BoFieldTypes.db_Alpha, BoFldSubTypes.st_None, BoYesNoEnum.tNO, {"S", "M"})
+        F.CreaTablaUsuario("TBL5", "Tabla", BoUTBTableType.bott_NoObject)
+        F.CreaCampoUsuario("@TBL5", "TALLA", "Talla", BoFieldTypes.db_Alpha, BoFldSubTypes.st_None, BoYesNoEnum.tNO, {"S", "M"})
         Assert.Equal("S=S,M=M", A.Sql("SELECT group_concat(FldValue || '=' || Descr) FROM UFD1 WHERE TableID = @p0", "@TBL5"))
-        F.Dx87Zf("@TBL5", "REF", "Ref", BoFieldTypes.db_Alpha, BoFldSubTypes.st_None, BoYesNoEnum.tYES, {"X"}, Nothing, "X", "TBL3")
+        F.CreaCampoUsuario("@TBL5", "REF", "Ref", BoFieldTypes.db_Alpha, BoFldSubTypes.st_None, BoYesNoEnum.tYES, {"X"}, Nothing, "X", "TBL3")
         Assert.Equal("TBL3||0", A.Sql("SELECT RTable || '|' || Dflt || '|' || Mandatory FROM CUFD WHERE AliasID = @p0", "REF"))
         Assert.Equal(2L, A.Sql("SELECT COUNT(*) FROM UFD1 WHERE TableID = @p0", "@TBL5"))
-        F.Dx87Zf("@TBL5", "PRECIO", "Precio", BoFieldTypes.db_Float, BoFldSubTypes.st_Price, BoYesNoEnum.tNO)
-        F.Dx87Zf("@TBL5", "NOTA", "Nota", BoFieldTypes.db_Memo, BoFldSubTypes.st_Price, BoYesNoEnum.tNO)
+        F.CreaCampoUsuario("@TBL5", "PRECIO", "Precio", BoFieldTypes.db_Float, BoFldSubTypes.st_Price, BoYesNoEnum.tNO)
+        F.CreaCampoUsuario("@TBL5", "NOTA", "Nota", BoFieldTypes.db_Memo, BoFldSubTypes.st_Price, BoYesNoEnum.tNO)
         Assert.Equal("1,0", A.Sql("SELECT group_concat(EditType) FROM CUFD WHERE AliasID IN (@p0, @p1)", "PRECIO", "NOTA"))
-        F.Dx87Zf("@TBL5", "TALLA", "Otra", BoFieldTypes.db_Alpha, BoFldSubTypes.st_None, BoYesNoEnum.tNO)
+        F.CreaCampoUsuario("@TBL5", "TALLA", "Otra", BoFieldTypes.db_Alpha, BoFldSubTypes.st_None, BoYesNoEnum.tNO)
         Assert.Equal("Talla", A.Sql("SELECT Descr FROM CUFD WHERE AliasID = @p0", "TALLA"))
-        F.Dx87Zf("@NOEXISTE", "X", "X", BoFieldTypes.db_Alpha, BoFldSubTypes.st_None, BoYesNoEnum.tNO)
+        F.CreaCampoUsuario("@NOEXISTE", "X", "X", BoFieldTypes.db_Alpha, BoFldSubTypes.st_None, BoYesNoEnum.tNO)
         Assert.Equal(0L, A.Sql("SELECT COUNT(*) FROM CUFD WHERE TableID = @p0", "@NOEXISTE"))
         Assert.Contains("FUN_CreaCampos, Nombre Tabla: @NOEXISTE", File.ReadAllText(Path.Combine("Logs", "FuncionesB1.txt")))
     End Sub
 
     <Fact>
     Public Sub J5_ExistingFieldRewrittenMissingFieldNotMade()
-        F.s4J6Lx("TBL6", "Tabla", BoUTBTableType.bott_NoObject)
-        F.Dx87Zf("@TBL6", "ESTADO", "Estado", BoFieldTypes.db_Alpha, BoFldSubTypes.st_None, BoYesNoEnum.tNO, {"A"})
+        F.CreaTablaUsuario("TBL6", "Tabla", BoUTBTableType.bott_NoObject)
+        F.CreaCampoUsuario("@TBL6", "ESTADO", "Estado", BoFieldTypes.db_Alpha, BoFldSubTypes.st_None, BoYesNoEnum.tNO, {"A"})
         F.CreaCampos("@TBL6", "ESTADO", "Estado nuevo", BoFieldTypes.db_Alpha, BoFldSubTypes.st_None, BoYesNoEnum.tYES, {"B", "C"}, {"Bajo", "Cerrado"}, "C")
         Assert.Equal("Estado nuevo|C|1", A.Sql("SELECT Descr || '|' || Dflt || '|' || Mandatory FROM CUFD WHERE AliasID = @p0", "ESTADO"))
         Assert.Equal("B=Bajo,C=Cerrado", A.Sql("SELECT group_concat(FldValue || '=' || Descr) FROM UFD1 WHERE TableID = @p0", "@TBL6"))
@@ -87,21 +87,21 @@ Public Class EstructuraTests
 
     <Fact>
     Public Sub J6_FieldLookupsFoundAndNotFoundAndSchemaQualified()
-        F.s4J6Lx("TBL7", "Tabla", BoUTBTableType.bott_NoObject)
+        F.CreaTablaUsuario("TBL7", "Tabla", BoUTBTableType.bott_NoObject)
         Campos("@TBL7", "UNO", "DOS")
         Assert.True(F.checkCampoBD("@TBL7", "DOS"))
         Assert.Equal("1", F.getCampoID("@TBL7", "DOS"))
-        Assert.Equal(1, F.Pn59Bw("@TBL7", "DOS"))
+        Assert.Equal(1, F.getIdUserField("@TBL7", "DOS"))
         Assert.Equal("DOS", F.getCampo("@TBL7", "DOS").Name)
         Assert.False(F.checkCampoBD("@TBL7", "TRES"))
         Assert.Equal("", F.getCampoID("@TBL7", "TRES"))
-        Assert.Equal(-1, F.Pn59Bw("@TBL7", "TRES"))
+        Assert.Equal(-1, F.getIdUserField("@TBL7", "TRES"))
         Assert.Null(F.getCampo("@TBL7", "TRES"))
         A.Compania.DbServerType = BoDataServerTypes.dst_HANADB
         Try
             Assert.True(F.checkCampoBD("@TBL7", "UNO"))
             Assert.Equal("0", F.getCampoID("@TBL7", "UNO"))
-            Assert.Equal(0, F.Pn59Bw("@TBL7", "UNO"))
+            Assert.Equal(0, F.getIdUserField("@TBL7", "UNO"))
             Assert.Equal("UNO", F.getCampo("@TBL7", "UNO").Name)
         Finally
             A.Compania.DbServerType = 0
@@ -110,7 +110,7 @@ Public Class EstructuraTests
 
     <Fact>
     Public Sub J7_FieldLinkedToTableAndToUdo()
-        F.s4J6Lx("TBL8", "Tabla", BoUTBTableType.bott_NoObject)
+        F.CreaTablaUsuario("TBL8", "Tabla", BoUTBTableType.bott_NoObject)
         Campos("@TBL8", "CLI", "DOC")
         F.VincularCampo("@TBL8", "CLI", "TBL3", FuncionesB1.TipoVinculo.TipoTabla)
         F.VincularCampo("@TBL8", "DOC", "MIUDO", FuncionesB1.TipoVinculo.TipoUdo)
@@ -124,7 +124,7 @@ Public Class EstructuraTests
 
     <Fact>
     Public Sub J8_KeysOfOneAndSeveralColumnsUniqueRefusesDuplicates()
-        F.s4J6Lx("TBL9", "Tabla", BoUTBTableType.bott_NoObject)
+        F.CreaTablaUsuario("TBL9", "Tabla", BoUTBTableType.bott_NoObject)
         Campos("@TBL9", "A", "B")
         F.CreaClave("K1", "@TBL9", {"A"}, BoYesNoEnum.tNO)
         F.CreaClave("K2", "@TBL9", {"A", "B"}, BoYesNoEnum.tYES)
@@ -136,12 +136,12 @@ Public Class EstructuraTests
 
     <Fact>
     Public Sub J29_SettingsRowStoredOnce()
-        F.s4J6Lx("GS_Configuracion", "Configuracion", BoUTBTableType.bott_NoObject)
+        F.CreaTablaUsuario("GS_Configuracion", "Configuracion", BoUTBTableType.bott_NoObject)
         Campos("@GS_Configuracion", "ws_FC", "ws_ND", "ws_NC", "ws_CE", "ws_RM", "ws_CL")
-        F.Rx14Ms()
+        F.GuardarConfiguracionServicios()
         Assert.Equal("YOUR_SERVICE_KEY", A.Sql("SELECT U_ws_CL FROM ""@GS_Configuracion"" WHERE Code = @p0", "99"))
         A.Sql("UPDATE ""@GS_Configuracion"" SET U_ws_CL = @p0", "editado")
-        F.Rx14Ms()
+        F.GuardarConfiguracionServicios()
         Assert.Equal("editado", A.Sql("SELECT group_concat(U_ws_CL) FROM ""@GS_Configuracion"""))
     End Sub
 End Class

@@ -17,14 +17,14 @@ Public Class InicioTests
         AddHandler System.Windows.Forms.Application.Idle, cerrar
         Inicio.Main({Path.Combine(Path.GetDirectoryName(A.Archivo), "inicio.db")})
         Assert.Equal("Contoso Play", titulo)
-        Assert.Equal("0", Inicio.Funciones.o3YSm6("SELECT COUNT(*) FROM OUTB"))
+        Assert.Equal("0", Inicio.Funciones.getRSvalueByIndex("SELECT COUNT(*) FROM OUTB"))
     End Sub
 
     <Fact>
     Public Sub J13_QueryValuesByNameAndIndexWithDefaults()
-        Assert.Equal("7", F.a9ADf4("SELECT 7 AS Siete", "Siete"))
-        Assert.Equal("2", F.o3YSm6("SELECT 1, 2", 1))
-        Assert.Equal("def", F.a9ADf4("SELECT FROM nada", "x", "def"))
-        Assert.Equal("def", F.o3YSm6("SELECT NULL", 0, "def"))
+        Assert.Equal("7", F.getRSvalue("SELECT 7 AS Siete", "Siete"))
+        Assert.Equal("2", F.getRSvalueByIndex("SELECT 1, 2", 1))
+        Assert.Equal("def", F.getRSvalue("SELECT FROM nada", "x", "def"))
+        Assert.Equal("def", F.getRSvalueByIndex("SELECT NULL", 0, "def"))
     End Sub
 End Class
