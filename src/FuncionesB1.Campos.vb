@@ -103,22 +103,22 @@ Partial Public Class FuncionesB1
     ''' SAPbobsCOM.BoFieldTypes.db_Float Numérico
     ''' SAPbobsCOM.BoFieldTypes.db_Memo Memo
     ''' </summary>
-    ''' <param name="NombreTablaxx"> Nombre de la tabla donde se creara el campo</param>
-    ''' <param name="NombreCampoxx">Nombre del campo a crear</param>
-    ''' <param name="DescripcionCampoxx">Descripcion del campo</param>
-    ''' <param name="TipoCampoxx">Tipo de campo SAPbobsCOM.BoFieldTypes</param>
-    ''' <param name="SubtipoCampoxx">Numérico: SAPbobsCOM.BoFldSubTypes  Texto:SAPbobsCOM.BoFldSubTypes</param>
-    ''' <param name="ValidValuesxx">Array de valores validos</param>
-    ''' <param name="ValidDescriptionxx">Array de descripcion de los valores validos</param>
-    ''' <param name="DefaultValuexx">Valor por defecto</param>
-    ''' <param name="MandatoryxxXX">SAPbobsCOM.BoYesNoEnum Valor Obligatorio</param>
-    ''' <param name="LinkedTablexx">Nombre de tabla a vincular</param>
-    Public Sub CreaCampos(ByVal NombreTablaxx As String, ByVal NombreCampoxx As String, ByVal DescripcionCampoxx As String, ByVal TipoCampoxx As Object, ByVal SubtipoCampoxx As Object,
-                          ByVal MandatoryxxXX As Object,
-                          Optional ByVal ValidValuesxx() As String = Nothing,
-                          Optional ByVal ValidDescriptionxx() As String = Nothing,
-                          Optional ByVal DefaultValuexx As String = "",
-                          Optional ByVal LinkedTablexx As String = "")
+    ''' <param name="NombreTabla"> Nombre de la tabla donde se creara el campo</param>
+    ''' <param name="NombreCampo">Nombre del campo a crear</param>
+    ''' <param name="DescripcionCampo">Descripcion del campo</param>
+    ''' <param name="TipoCampo">Tipo de campo SAPbobsCOM.BoFieldTypes</param>
+    ''' <param name="SubtipoCampo">Numérico: SAPbobsCOM.BoFldSubTypes  Texto:SAPbobsCOM.BoFldSubTypes</param>
+    ''' <param name="ValidValues">Array de valores validos</param>
+    ''' <param name="ValidDescription">Array de descripcion de los valores validos</param>
+    ''' <param name="DefaultValue">Valor por defecto</param>
+    ''' <param name="Mandatory">SAPbobsCOM.BoYesNoEnum Valor Obligatorio</param>
+    ''' <param name="LinkedTable">Nombre de tabla a vincular</param>
+    Public Sub CreaCampos(ByVal NombreTabla As String, ByVal NombreCampo As String, ByVal DescripcionCampo As String, ByVal TipoCampo As Object, ByVal SubtipoCampo As Object,
+                          ByVal Mandatory As Object,
+                          Optional ByVal ValidValues() As String = Nothing,
+                          Optional ByVal ValidDescription() As String = Nothing,
+                          Optional ByVal DefaultValue As String = "",
+                          Optional ByVal LinkedTable As String = "")
 
         Dim lRetCode As Integer
 
@@ -132,70 +132,70 @@ Partial Public Class FuncionesB1
             ''''''''''''''''''
             'Inicio del Update
 
-            ls_respuesta = getCampoID(NombreTablaxx, NombreCampoxx)
+            ls_respuesta = getCampoID(NombreTabla, NombreCampo)
             ' Only an existing field is updated. If it is not found, no Update runs and lRetCode
             ' stays 0, so the success branch below is taken.
             If ls_respuesta <> "" Then
                 'Recupera el directorio base de datos
                 oFieldsMD = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
                 ' The ID text from getCampoID must convert with CInt; it is the field number
-                ' within NombreTablaxx.
-                oFieldsMD.GetByKey(NombreTablaxx, CInt(ls_respuesta))
+                ' within NombreTabla.
+                oFieldsMD.GetByKey(NombreTabla, CInt(ls_respuesta))
 
-                oFieldsMD.TableName = NombreTablaxx
-                oFieldsMD.Name = NombreCampoxx
-                oFieldsMD.Description = DescripcionCampoxx
-                oFieldsMD.Type = TipoCampoxx
+                oFieldsMD.TableName = NombreTabla
+                oFieldsMD.Name = NombreCampo
+                oFieldsMD.Description = DescripcionCampo
+                oFieldsMD.Type = TipoCampo
 
                 ' SubType is set only for Float, Date and Alpha; a Memo field keeps the subtype it
                 ' was loaded with.
-                If TipoCampoxx = SAPbobsCOM.BoFieldTypes.db_Float Then
-                    oFieldsMD.SubType = SubtipoCampoxx
+                If TipoCampo = SAPbobsCOM.BoFieldTypes.db_Float Then
+                    oFieldsMD.SubType = SubtipoCampo
                 End If
 
-                If TipoCampoxx = SAPbobsCOM.BoFieldTypes.db_Date Then
-                    oFieldsMD.SubType = SubtipoCampoxx
+                If TipoCampo = SAPbobsCOM.BoFieldTypes.db_Date Then
+                    oFieldsMD.SubType = SubtipoCampo
                 End If
 
-                If TipoCampoxx = SAPbobsCOM.BoFieldTypes.db_Alpha Then
-                    oFieldsMD.SubType = SubtipoCampoxx
+                If TipoCampo = SAPbobsCOM.BoFieldTypes.db_Alpha Then
+                    oFieldsMD.SubType = SubtipoCampo
                 End If
 
                 'Memo? no necesita Subtipo
 
-                If LinkedTablexx <> "" Then
-                    oFieldsMD.LinkedTable = LinkedTablexx
+                If LinkedTable <> "" Then
+                    oFieldsMD.LinkedTable = LinkedTable
                 Else
 
                     'Definir valores validos y valor por defecto si el campo no esta vinculado a tabla existente
-                    If Not ValidValuesxx Is Nothing Then
+                    If Not ValidValues Is Nothing Then
 
 
                         oFieldsMD.ValidValues.Delete()
-                        ' ValidDescriptionxx is read by the same index, so when given it must have
-                        ' at least as many items as ValidValuesxx.
-                        For i As Integer = 0 To ValidValuesxx.Length - 1
+                        ' ValidDescription is read by the same index, so when given it must have
+                        ' at least as many items as ValidValues.
+                        For i As Integer = 0 To ValidValues.Length - 1
                             ' Without descriptions, each value also serves as its own description.
-                            If ValidDescriptionxx Is Nothing Then
-                                oFieldsMD.ValidValues.Description = ValidValuesxx(i)
+                            If ValidDescription Is Nothing Then
+                                oFieldsMD.ValidValues.Description = ValidValues(i)
                             Else
-                                oFieldsMD.ValidValues.Description = ValidDescriptionxx(i)
+                                oFieldsMD.ValidValues.Description = ValidDescription(i)
                             End If
 
-                            oFieldsMD.ValidValues.Value = ValidValuesxx(i)
+                            oFieldsMD.ValidValues.Value = ValidValues(i)
                             oFieldsMD.ValidValues.Add()
                         Next
                     End If
 
 
-                    If DefaultValuexx <> "" Then
-                        oFieldsMD.DefaultValue = DefaultValuexx
+                    If DefaultValue <> "" Then
+                        oFieldsMD.DefaultValue = DefaultValue
                     End If
 
                     ' Mandatory is written only for tYES; any other input leaves the flag as
                     ' loaded by GetByKey.
-                    If MandatoryxxXX = SAPbobsCOM.BoYesNoEnum.tYES Then
-                        oFieldsMD.Mandatory = MandatoryxxXX
+                    If Mandatory = SAPbobsCOM.BoYesNoEnum.tYES Then
+                        oFieldsMD.Mandatory = Mandatory
                     End If
 
                 End If
@@ -210,11 +210,11 @@ Partial Public Class FuncionesB1
             If lRetCode <> 0 Then
                 fCompany.GetLastError(lRetCode, sErrMsg)
                 If mostrarMensajesError Then
-                    fPappl.StatusBar.SetText("Campo " & NombreCampoxx & ": " & sErrMsg, BoMessageTime.bmt_Medium, BoStatusBarMessageType.smt_Error)
+                    fPappl.StatusBar.SetText("Campo " & NombreCampo & ": " & sErrMsg, BoMessageTime.bmt_Medium, BoStatusBarMessageType.smt_Error)
                 End If
             Else
                 If mostrarMensajesExito Then
-                    fPappl.StatusBar.SetText("Campo " & NombreCampoxx & ": Creado con éxito", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
+                    fPappl.StatusBar.SetText("Campo " & NombreCampo & ": Creado con éxito", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Success)
                 End If
 
             End If
@@ -241,11 +241,11 @@ Partial Public Class FuncionesB1
     ''' <summary>
     ''' Crear claves de la tabla virtual
     ''' </summary>
-    ''' <param name="KeyNamexx">Nombre de la llave a crear</param>
-    ''' <param name="TableNamexx">Nombre de la tabla</param>
-    ''' <param name="AliasesColumnasxx">Alias de las columnas que contendran la llave</param>
-    ''' <param name="Uniquexx">SAPbobsCOM.BoYesNoEnum</param>
-    Public Sub CreaClave(ByVal KeyNamexx As String, ByVal TableNamexx As String, ByVal AliasesColumnasxx() As String, ByVal Uniquexx As Object)
+    ''' <param name="KeyName">Nombre de la llave a crear</param>
+    ''' <param name="TableName">Nombre de la tabla</param>
+    ''' <param name="AliasesColumnas">Alias de las columnas que contendran la llave</param>
+    ''' <param name="Unique">SAPbobsCOM.BoYesNoEnum</param>
+    Public Sub CreaClave(ByVal KeyName As String, ByVal TableName As String, ByVal AliasesColumnas() As String, ByVal Unique As Object)
 
         Try
 
@@ -258,16 +258,16 @@ Partial Public Class FuncionesB1
                 Dim i As Integer = 0
                 Dim sErrMsg As String = ""
 
-                oUserKeysMD.KeyName = KeyNamexx
-                oUserKeysMD.TableName = TableNamexx
-                oUserKeysMD.Unique = Uniquexx
+                oUserKeysMD.KeyName = KeyName
+                oUserKeysMD.TableName = TableName
+                oUserKeysMD.Unique = Unique
 
                 ' Add is called only between aliases, so the last alias fills the current element
                 ' without appending an empty one. For example, 3 aliases give 2 Add calls.
-                For i = 0 To AliasesColumnasxx.Length - 1
-                    oUserKeysMD.Elements.ColumnAlias = AliasesColumnasxx(i)
+                For i = 0 To AliasesColumnas.Length - 1
+                    oUserKeysMD.Elements.ColumnAlias = AliasesColumnas(i)
 
-                    If i < AliasesColumnasxx.Length - 1 Then
+                    If i < AliasesColumnas.Length - 1 Then
                         oUserKeysMD.Elements.Add()
                     End If
                 Next
@@ -293,7 +293,7 @@ Partial Public Class FuncionesB1
         End Try
     End Sub
 
-    Public Sub creaQuery(ByVal NombreQueryxxx As String, ByVal Queryxxx As String, ByVal GrupoQueryxxx As String, Optional ByVal boBorraQueryAntes As Boolean = False)
+    Public Sub creaQuery(ByVal NombreQuery As String, ByVal Query As String, ByVal GrupoQuery As String, Optional ByVal boBorraQueryAntes As Boolean = False)
 
         Dim oUsrQueries As Object
         Dim lErrCode As Integer
@@ -303,17 +303,17 @@ Partial Public Class FuncionesB1
 
             ' When requested, the delete step runs before the new query is added.
             If boBorraQueryAntes Then
-                EliminarQuery(GrupoQueryxxx, "YYYYYYYYYYYYYYYYYYYY")
+                EliminarQuery(GrupoQuery, "YYYYYYYYYYYYYYYYYYYY")
             End If
 
             sErrMsg = ""
             oUsrQueries = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserQueries)
 
-            oUsrQueries.Query = Queryxxx
-            ' The category is looked up by group name, so GrupoQueryxxx must name an existing
+            oUsrQueries.Query = Query
+            ' The category is looked up by group name, so GrupoQuery must name an existing
             ' query category.
-            oUsrQueries.QueryCategory = getIdQueryCat(GrupoQueryxxx)
-            oUsrQueries.QueryDescription = NombreQueryxxx
+            oUsrQueries.QueryCategory = getIdQueryCat(GrupoQuery)
+            oUsrQueries.QueryDescription = NombreQuery
 
             lErrCode = oUsrQueries.Add
             If lErrCode <> 0 Then

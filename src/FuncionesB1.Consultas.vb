@@ -5,7 +5,7 @@ Partial Public Class FuncionesB1
 
     'regresa un Entero
     Public Function getIdBanco(bankCode As String) As Integer
-        Dim lRetCode As Integer
+        Dim absEntry As Integer
         Try
             Dim lsqlstr As String
 
@@ -26,23 +26,23 @@ Partial Public Class FuncionesB1
             ' Only the first column of the first row is read; -1 is returned both when nothing
             ' matches and on any error.
             If oRecordSet.EoF = False Then
-                lRetCode = oRecordSet.Fields.Item(0).Value
+                absEntry = oRecordSet.Fields.Item(0).Value
             Else
-                lRetCode = -1
+                absEntry = -1
             End If
             LiberarObjeto(oRecordSet)
 
         Catch ex As Exception
-            lRetCode = -1
+            absEntry = -1
         End Try
 
-        Return lRetCode
+        Return absEntry
     End Function
 
 
     'regresa un Entero
     Public Function getIdUserField(tableId As String, aliasId As String) As Integer
-        Dim lRetCode As Integer
+        Dim fieldId As Integer
         Dim oRecordSet
         Dim lsqlstr As String = ""
         Try
@@ -59,17 +59,17 @@ Partial Public Class FuncionesB1
             oRecordSet.DoQuery(lsqlstr)
 
             If oRecordSet.EoF = False Then
-                lRetCode = oRecordSet.Fields.Item(0).Value
+                fieldId = oRecordSet.Fields.Item(0).Value
             Else
-                lRetCode = -1
+                fieldId = -1
             End If
             LiberarObjeto(oRecordSet)
         Catch ex As Exception
             ' The failing query text is logged with the message.
             Utilitario.Util_Log.Escribir_Log("getIdUserField , Error: " & ex.Message.ToString & " Qry: " & lsqlstr, "FuncionesB1")
-            lRetCode = -1
+            fieldId = -1
         End Try
-        Return lRetCode
+        Return fieldId
     End Function
 
     Public Function GetEventForm(pVal As Object)

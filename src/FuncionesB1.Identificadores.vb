@@ -4,7 +4,7 @@ Partial Public Class FuncionesB1
     ''' Returns the saved query's key for a name within a category, or -1 when nothing matches or
     ''' the lookup fails.
     ''' </summary>
-    Function getIdQuery(pQueryName As String, pCodigoFormulario As Integer) As Integer
+    Function getIdQuery(pQueryName As String, pCategoria As Integer) As Integer
         Try
             Dim fBuscar As Object, oRec As Object
             Dim nValor As Integer = -1
@@ -15,9 +15,9 @@ Partial Public Class FuncionesB1
             If fCompany.DbServerType = "9" Then
                 ' Doubling quotes keeps a name such as O'Neil inside the literal as 'O''Neil'; the
                 ' category is an Integer, so it goes in unquoted.
-                fBuscar.DoQuery("SELECT ""IntrnalKey"" as Id FROM """ & fCompany.CompanyDB & """.""OUQR"" WHERE ""QName"" = '" & Replace(pQueryName, "'", "''") & "'  AND ""QCategory"" = " & pCodigoFormulario)
+                fBuscar.DoQuery("SELECT ""IntrnalKey"" as Id FROM """ & fCompany.CompanyDB & """.""OUQR"" WHERE ""QName"" = '" & Replace(pQueryName, "'", "''") & "'  AND ""QCategory"" = " & pCategoria)
             Else
-                fBuscar.DoQuery("SELECT ""IntrnalKey"" as 'Id' FROM OUQR WHERE ""QName"" = '" & Replace(pQueryName, "'", "''") & "'  AND ""QCategory"" = " & pCodigoFormulario)
+                fBuscar.DoQuery("SELECT ""IntrnalKey"" as 'Id' FROM OUQR WHERE ""QName"" = '" & Replace(pQueryName, "'", "''") & "'  AND ""QCategory"" = " & pCategoria)
             End If
 
             ' Only the first matching row is read.
@@ -37,16 +37,16 @@ Partial Public Class FuncionesB1
     ''' <summary>
     ''' Behaves like getIdQuery: the recordset, server type and schema all come from fCompany.
     ''' </summary>
-    Public Function getIdQuery2(ByVal pQueryName As String, ByVal pCodigoFormulario As Integer, ByVal pCompany As Object) As Integer
+    Public Function getIdQuery2(ByVal pQueryName As String, ByVal pCategoria As Integer, ByVal pCompany As Object) As Integer
         Try
             Dim fBuscar As Object, oRec As Object
             Dim nValor As Integer = -1
 
             fBuscar = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             If fCompany.DbServerType = "9" Then
-                fBuscar.DoQuery("SELECT ""IntrnalKey"" as Id FROM """ & fCompany.CompanyDB & """.""OUQR"" WHERE ""QName"" = '" & Replace(pQueryName, "'", "''") & "'  AND ""QCategory"" = " & pCodigoFormulario)
+                fBuscar.DoQuery("SELECT ""IntrnalKey"" as Id FROM """ & fCompany.CompanyDB & """.""OUQR"" WHERE ""QName"" = '" & Replace(pQueryName, "'", "''") & "'  AND ""QCategory"" = " & pCategoria)
             Else
-                fBuscar.DoQuery("SELECT ""IntrnalKey"" as 'Id' FROM OUQR WHERE ""QName"" = '" & Replace(pQueryName, "'", "''") & "'  AND ""QCategory"" = " & pCodigoFormulario)
+                fBuscar.DoQuery("SELECT ""IntrnalKey"" as 'Id' FROM OUQR WHERE ""QName"" = '" & Replace(pQueryName, "'", "''") & "'  AND ""QCategory"" = " & pCategoria)
             End If
             If fBuscar.EoF = False Then
                 nValor = fBuscar.Fields.Item("Id").Value

@@ -18,11 +18,11 @@ Partial Public Class FuncionesB1
 
             Dim rutaArchivo As String = Application.StartupPath + "\" + carpetaReportes + "\" + nombreLayout + ".xml"
 
-            Dim SDMClientService, DataInterface, Layout, LayoutXML
+            Dim ServicioCompania, ServicioLayouts, Layout, LayoutXML
 
-            SDMClientService = fCompany.GetCompanyService
+            ServicioCompania = fCompany.GetCompanyService
 
-            DataInterface = SDMClientService.GetBusinessService(SAPbobsCOM.ServiceTypes.ReportLayoutsService)
+            ServicioLayouts = ServicioCompania.GetBusinessService(SAPbobsCOM.ServiceTypes.ReportLayoutsService)
 
             'Esta parte es la que cambia respecto a la rutina del ejemplo
             Dim rset As Object = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
@@ -38,9 +38,9 @@ Partial Public Class FuncionesB1
                 ' The file is read from StartupPath\carpetaReportes\<nombreLayout>.xml. This is
                 ' the same path ExportarLayout writes to, but ExportarLayout names the file by layout
                 ' code, so both routines line up only when the name and the code match.
-                LayoutXML = DataInterface.GetDataInterfaceFromXMLFile(rutaArchivo)
+                LayoutXML = ServicioLayouts.GetDataInterfaceFromXMLFile(rutaArchivo)
 
-                Layout = DataInterface.AddReportLayout(LayoutXML)
+                Layout = ServicioLayouts.AddReportLayout(LayoutXML)
 
                 ' Layout and LayoutXML exist only when the import ran, so they are released only
                 ' inside this branch.
@@ -55,11 +55,11 @@ Partial Public Class FuncionesB1
             LiberarObjeto(rset)
             rset = Nothing
 
-            Marshal.ReleaseComObject(SDMClientService)
-            SDMClientService = Nothing
+            Marshal.ReleaseComObject(ServicioCompania)
+            ServicioCompania = Nothing
 
-            Marshal.ReleaseComObject(DataInterface)
-            DataInterface = Nothing
+            Marshal.ReleaseComObject(ServicioLayouts)
+            ServicioLayouts = Nothing
 
 
             GC.Collect()
@@ -88,32 +88,32 @@ Partial Public Class FuncionesB1
         '' =============================================================
         Try
 
-            Dim SDMClientService, DataInterface, LayoutParams, strLayout
+            Dim ServicioCompania, ServicioLayouts, LayoutParams, Layout
 
-            SDMClientService = fCompany.GetCompanyService
+            ServicioCompania = fCompany.GetCompanyService
 
-            DataInterface = SDMClientService.GetBusinessService(SAPbobsCOM.ServiceTypes.ReportLayoutsService)
+            ServicioLayouts = ServicioCompania.GetBusinessService(SAPbobsCOM.ServiceTypes.ReportLayoutsService)
 
             ''Esta parte es la que cambia respecto a la rutina del ejemplo
 
-            LayoutParams = DataInterface.GetDataInterface(SAPbobsCOM.ReportLayoutsServiceDataInterfaces.rlsdiReportLayoutParams)
+            LayoutParams = ServicioLayouts.GetDataInterface(SAPbobsCOM.ReportLayoutsServiceDataInterfaces.rlsdiReportLayoutParams)
 
 
             ' The service fetches the layout by its code, not by its DocName.
             LayoutParams.LayoutCode = codigoLayout
 
-            strLayout = DataInterface.GetReportLayout(LayoutParams)
+            Layout = ServicioLayouts.GetReportLayout(LayoutParams)
 
             Dim rutaArchivo As String = ""
 
             rutaArchivo = Application.StartupPath + "\" + carpetaReportes + "\" + codigoLayout + ".xml"
 
-            strLayout.ToXMLFile(rutaArchivo)
+            Layout.ToXMLFile(rutaArchivo)
 
-            LiberarObjeto(strLayout)
+            LiberarObjeto(Layout)
             LiberarObjeto(LayoutParams)
-            LiberarObjeto(DataInterface)
-            LiberarObjeto(SDMClientService)
+            LiberarObjeto(ServicioLayouts)
+            LiberarObjeto(ServicioCompania)
 
         Catch ex As Exception
             Utilitario.Util_Log.Escribir_Log("ExportarLayout , Layout: " & codigoLayout & " - Error: " & ex.Message.ToString(), "FuncionesB1")

@@ -2,24 +2,24 @@ Partial Public Class FuncionesB1
 
 #Region "Business Objects"
 
-    Public Sub createQuery(ByVal Sqlname As String, ByVal sql As String, ByVal queryCategoryName As String, ByVal TipoFila As Object, Optional ByVal existeCategory As Boolean = False)
+    Public Sub createQuery(ByVal Sqlname As String, ByVal sql As String, ByVal queryCategoryName As String, ByVal compania As Object, Optional ByVal existeCategory As Boolean = False)
         Try
             If existeCategory Then
-                createQueryCategory(queryCategoryName, TipoFila, "YYYYYYYYYYYYYYYYYYYY")
+                createQueryCategory(queryCategoryName, compania, "YYYYYYYYYYYYYYYYYYYY")
             End If
 
             Dim err As String = ""
             Dim oItem As Object
             Dim ErrCode As Integer
 
-            oItem = TipoFila.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserQueries)
+            oItem = compania.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserQueries)
             oItem.Query = sql
-            oItem.QueryCategory = getIdQueryCat2(queryCategoryName, TipoFila)
+            oItem.QueryCategory = getIdQueryCat2(queryCategoryName, compania)
             oItem.QueryDescription = Sqlname
             ErrCode = oItem.Add
 
             If ErrCode <> 0 Then
-                TipoFila.GetLastError(ErrCode, err)
+                compania.GetLastError(ErrCode, err)
                 Utilitario.Util_Log.Escribir_Log("createQuery , Error: " & err, "FuncionesB1")
             End If
 
@@ -49,14 +49,14 @@ Partial Public Class FuncionesB1
     End Sub
 
     ''' <summary>
-    ''' This works like the overload above but uses the company object passed in TipoFila instead of
+    ''' This works like the overload above but uses the company object passed in compania instead of
     ''' fCompany.
     ''' </summary>
-    Public Sub createQueryCategory(ByVal QueryCategoryName As String, ByVal TipoFila As Object, Optional ByVal permisos As String = "YYYYYYYYYYYYYYYYYYYY")
+    Public Sub createQueryCategory(ByVal QueryCategoryName As String, ByVal compania As Object, Optional ByVal permisos As String = "YYYYYYYYYYYYYYYYYYYY")
         Try
-            If getIdQueryCat2(QueryCategoryName, TipoFila) = -1 Then
+            If getIdQueryCat2(QueryCategoryName, compania) = -1 Then
                 Dim Category As Object
-                Category = TipoFila.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oQueryCategories)
+                Category = compania.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oQueryCategories)
                 Category.Name = QueryCategoryName
                 Category.Permissions = permisos
                 Category.Add()
@@ -144,11 +144,11 @@ Partial Public Class FuncionesB1
         Dim oRsult As Object
         Dim oDocs As Object
         Dim oLine As Object
-        Dim foo As System.Object
+        Dim servicioAlertas As System.Object
 
-        foo = fCompany.GetCompanyService().GetBusinessService(SAPbobsCOM.ServiceTypes.AlertManagementService)
+        servicioAlertas = fCompany.GetCompanyService().GetBusinessService(SAPbobsCOM.ServiceTypes.AlertManagementService)
 
-        oAlertMngPrams = foo.GetDataInterface(SAPbobsCOM.AlertManagementServiceDataInterfaces.atsdiAlertManagement)
+        oAlertMngPrams = servicioAlertas.GetDataInterface(SAPbobsCOM.AlertManagementServiceDataInterfaces.atsdiAlertManagement)
 
         oAlertMngPrams.Name = nombre
         oAlertMngPrams.QueryID = idQueryID
@@ -166,7 +166,7 @@ Partial Public Class FuncionesB1
         'Set send internal property
         oLine.SendInternal = SAPbobsCOM.BoYesNoEnum.tYES
         'Add
-        oRsult = foo.AddAlertManagement(oAlertMngPrams)
+        oRsult = servicioAlertas.AddAlertManagement(oAlertMngPrams)
     End Sub
 
     ''' <summary>
@@ -175,20 +175,20 @@ Partial Public Class FuncionesB1
     ''' </summary>
     Public Function getCampo(ByVal tableID As String, ByVal AliasID As String) As Object
         Try
-            Dim oCompany As Object
+            Dim oRecordset As Object
             Dim FieldID As Integer
             Dim oItem As Object
 
-            oCompany = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
+            oRecordset = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             ' For server type "9", CUFD is qualified with the company database name.
             If fCompany.DbServerType = "9" Then
-                oCompany.DoQuery("select ""FieldID"" from """ & fCompany.CompanyDB & """.CUFD where ""TableID"" = '" & Replace(tableID, "'", "''") & "' and ""AliasID"" = '" & Replace(AliasID, "'", "''") & "'")
+                oRecordset.DoQuery("select ""FieldID"" from """ & fCompany.CompanyDB & """.CUFD where ""TableID"" = '" & Replace(tableID, "'", "''") & "' and ""AliasID"" = '" & Replace(AliasID, "'", "''") & "'")
             Else
-                oCompany.DoQuery("select ""FieldID"" from CUFD where ""TableID"" = '" + Replace(tableID, "'", "''") + "' and ""AliasID"" = '" + Replace(AliasID, "'", "''") + "'")
+                oRecordset.DoQuery("select ""FieldID"" from CUFD where ""TableID"" = '" + Replace(tableID, "'", "''") + "' and ""AliasID"" = '" + Replace(AliasID, "'", "''") + "'")
             End If
 
             FieldID = 0
-            FieldID = oCompany.Fields.Item(0).Value.ToString
+            FieldID = oRecordset.Fields.Item(0).Value.ToString
 
             oItem = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
             oItem.GetByKey(tableID, FieldID)
