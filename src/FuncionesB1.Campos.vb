@@ -25,9 +25,9 @@ Partial Public Class FuncionesB1
         Try
             lRs_resultados = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
 
-            ' DbServerType "9" takes the branch with quoted identifiers qualified by the CompanyDB
-            ' schema; every other server type uses plain identifiers on CUFD.
-            If (fCompany.DbServerType = "9") Then
+            ' DbServerType dst_HANADB takes the branch with quoted identifiers qualified by the
+            ' CompanyDB schema; every other server type uses plain identifiers on CUFD.
+            If (fCompany.DbServerType = BoDataServerTypes.dst_HANADB) Then
                 ' Single quotes in the table and alias are doubled so they stay inside the SQL
                 ' string literals.
                 ls_consulta = " SELECT ""TableID""  FROM """ & fCompany.CompanyDB & """.""CUFD""  WHERE ""TableID"" ='" & Replace(gs_nombre_Tabla, "'", "''") & "' AND ""AliasID"" = '" & Replace(gs_alias_Campo, "'", "''") & "'"
@@ -63,7 +63,7 @@ Partial Public Class FuncionesB1
         Try
             lRs_resultados = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
 
-            If (fCompany.DbServerType = "9") Then
+            If (fCompany.DbServerType = BoDataServerTypes.dst_HANADB) Then
                 ls_consulta = " SELECT ""FieldID""  FROM """ & fCompany.CompanyDB & """.""CUFD""  WHERE ""TableID"" ='" & Replace(gs_nombre_Tabla, "'", "''") & "' AND ""AliasID"" = '" & Replace(gs_alias_Campo, "'", "''") & "'"
             Else
                 ls_consulta = "SELECT FieldID  FROM CUFD  WHERE TableID ='" & Replace(gs_nombre_Tabla, "'", "''") & "' AND AliasID = '" & Replace(gs_alias_Campo, "'", "''") & "'"

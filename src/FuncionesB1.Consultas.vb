@@ -9,10 +9,10 @@ Partial Public Class FuncionesB1
         Try
             Dim lsqlstr As String
 
-            ' When DbServerType is "9" the table is qualified with the company database name and
-            ' every identifier is quoted; otherwise ODSC is read unqualified from the current
+            ' When DbServerType is dst_HANADB the table is qualified with the company database name
+            ' and every identifier is quoted; otherwise ODSC is read unqualified from the current
             ' database.
-            If fCompany.DbServerType = "9" Then
+            If fCompany.DbServerType = BoDataServerTypes.dst_HANADB Then
                 ' Single quotes are doubled so a bank code containing an apostrophe stays inside
                 ' the string literal.
                 lsqlstr = "SELECT ""AbsEntry"" FROM """ & fCompany.CompanyDB & """.""ODSC"" WHERE ""BankCode""='" & Replace(bankCode, "'", "''") & "'"
@@ -48,7 +48,7 @@ Partial Public Class FuncionesB1
         Try
 
 
-            If fCompany.DbServerType = "9" Then
+            If fCompany.DbServerType = BoDataServerTypes.dst_HANADB Then
                 ' The column names differ in case between the two branches (FieldID/TableID versus
                 ' FieldId/TableId).
                 lsqlstr = "SELECT ""FieldID"" FROM """ & fCompany.CompanyDB & """.""CUFD"" WHERE ""TableID"" ='" & Replace(tableId, "'", "''") & "' AND ""AliasID"" = '" & Replace(aliasId, "'", "''") & "'"

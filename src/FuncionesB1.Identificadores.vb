@@ -10,9 +10,9 @@ Partial Public Class FuncionesB1
             Dim nValor As Integer = -1
 
             fBuscar = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-            ' Server type "9" needs the company schema named before the table; the other server
-            ' resolves OUQR in the connected database.
-            If fCompany.DbServerType = "9" Then
+            ' Server type dst_HANADB needs the company schema named before the table; the other
+            ' server resolves OUQR in the connected database.
+            If fCompany.DbServerType = BoDataServerTypes.dst_HANADB Then
                 ' Doubling quotes keeps a name such as O'Neil inside the literal as 'O''Neil'; the
                 ' category is an Integer, so it goes in unquoted.
                 fBuscar.DoQuery("SELECT ""IntrnalKey"" as Id FROM """ & fCompany.CompanyDB & """.""OUQR"" WHERE ""QName"" = '" & Replace(pQueryName, "'", "''") & "'  AND ""QCategory"" = " & pCategoria)
@@ -43,7 +43,7 @@ Partial Public Class FuncionesB1
             Dim nValor As Integer = -1
 
             fBuscar = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-            If fCompany.DbServerType = "9" Then
+            If fCompany.DbServerType = BoDataServerTypes.dst_HANADB Then
                 fBuscar.DoQuery("SELECT ""IntrnalKey"" as Id FROM """ & fCompany.CompanyDB & """.""OUQR"" WHERE ""QName"" = '" & Replace(pQueryName, "'", "''") & "'  AND ""QCategory"" = " & pCategoria)
             Else
                 fBuscar.DoQuery("SELECT ""IntrnalKey"" as 'Id' FROM OUQR WHERE ""QName"" = '" & Replace(pQueryName, "'", "''") & "'  AND ""QCategory"" = " & pCategoria)
@@ -67,7 +67,7 @@ Partial Public Class FuncionesB1
             Dim nValor As Integer = -1
 
             fBuscar = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-            If fCompany.DbServerType = "9" Then
+            If fCompany.DbServerType = BoDataServerTypes.dst_HANADB Then
                 fBuscar.DoQuery("SELECT ""CategoryId"" as Id FROM """ & fCompany.CompanyDB & """.""OQCN"" WHERE ""CatName"" = '" & Replace(pCategoryName, "'", "''") & "'")
             Else
                 fBuscar.DoQuery("SELECT ""CategoryId"" as 'Id' FROM ""OQCN"" WHERE ""CatName"" = '" & Replace(pCategoryName, "'", "''") & "'")
@@ -93,7 +93,7 @@ Partial Public Class FuncionesB1
             Dim nValor As Integer = -1
 
             fBuscar = pCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-            If fCompany.DbServerType = "9" Then
+            If fCompany.DbServerType = BoDataServerTypes.dst_HANADB Then
                 fBuscar.DoQuery("SELECT ""CategoryId"" as Id FROM """ & fCompany.CompanyDB & """.""OQCN"" WHERE ""CatName"" = '" & Replace(pCategoryName, "'", "''") & "'")
             Else
                 fBuscar.DoQuery("SELECT ""CategoryId"" as 'Id' FROM ""OQCN"" WHERE ""CatName"" = '" & Replace(pCategoryName, "'", "''") & "'")
@@ -119,7 +119,7 @@ Partial Public Class FuncionesB1
             Dim fBuscar As Object, query As String, oRec As Object
 
             fBuscar = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-            If fCompany.DbServerType = "9" Then
+            If fCompany.DbServerType = BoDataServerTypes.dst_HANADB Then
                 query = "SELECT ""IndexID"" FROM """ & fCompany.CompanyDB & """.""CSHS"" WHERE ""FormID""='" & Replace(pFormID, "'", "''") & "' and ""ItemID""='" & Replace(pItemID, "'", "''") & "' and ""ColID""='" & Replace(pColID, "'", "''") & "'"
             Else
                 query = "SELECT ""IndexID"" FROM ""CSHS"" WHERE ""FormID""='" & Replace(pFormID, "'", "''") & "' and ""ItemID""='" & Replace(pItemID, "'", "''") & "' and ""ColID""='" & Replace(pColID, "'", "''") & "'"

@@ -180,8 +180,8 @@ Partial Public Class FuncionesB1
             Dim oItem As Object
 
             oRecordset = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-            ' For server type "9", CUFD is qualified with the company database name.
-            If fCompany.DbServerType = "9" Then
+            ' For server type dst_HANADB, CUFD is qualified with the company database name.
+            If fCompany.DbServerType = BoDataServerTypes.dst_HANADB Then
                 oRecordset.DoQuery("select ""FieldID"" from """ & fCompany.CompanyDB & """.CUFD where ""TableID"" = '" & Replace(tableID, "'", "''") & "' and ""AliasID"" = '" & Replace(AliasID, "'", "''") & "'")
             Else
                 oRecordset.DoQuery("select ""FieldID"" from CUFD where ""TableID"" = '" + Replace(tableID, "'", "''") + "' and ""AliasID"" = '" + Replace(AliasID, "'", "''") + "'")
