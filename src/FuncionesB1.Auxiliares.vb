@@ -32,7 +32,7 @@ Partial Public Class FuncionesB1
                 LiberarObjeto(consultas)
             End If
         Catch ex As Exception
-            Utilitario.Util_Log.Escribir_Log("EliminarQuery , Error: " & ex.Message.ToString(), "FuncionesB1")
+            Utilitario.Util_Log.Escribir_Log("EliminarQuery , Error: " & ex.Message, "FuncionesB1")
         End Try
     End Sub
 

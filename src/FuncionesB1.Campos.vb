@@ -43,7 +43,7 @@ Partial Public Class FuncionesB1
 
         Catch ex As Exception
             Utilitario.Util_Log.Escribir_Log("FUN_CreaCampos_checkCampoBD_Catch, Query: " & ls_consulta, "FuncionesB1")
-            Utilitario.Util_Log.Escribir_Log("FUN_CreaCampos_checkCampoBD_Catch, Nombre Tabla: " & gs_nombre_Tabla & "- Nombre Campo: " & gs_alias_Campo & "-Error: " & ex.Message.ToString, "FuncionesB1")
+            Utilitario.Util_Log.Escribir_Log("FUN_CreaCampos_checkCampoBD_Catch, Nombre Tabla: " & gs_nombre_Tabla & "- Nombre Campo: " & gs_alias_Campo & "-Error: " & ex.Message, "FuncionesB1")
         End Try
 
         checkCampoBD = lb_existeCampo

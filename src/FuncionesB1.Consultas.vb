@@ -66,7 +66,7 @@ Partial Public Class FuncionesB1
             LiberarObjeto(oRecordSet)
         Catch ex As Exception
             ' The failing query text is logged with the message.
-            Utilitario.Util_Log.Escribir_Log("getIdUserField , Error: " & ex.Message.ToString & " Qry: " & lsqlstr, "FuncionesB1")
+            Utilitario.Util_Log.Escribir_Log("getIdUserField , Error: " & ex.Message & " Qry: " & lsqlstr, "FuncionesB1")
             fieldId = -1
         End Try
         Return fieldId
@@ -139,7 +139,7 @@ Partial Public Class FuncionesB1
             getRSvalue = ValorComoTexto(oRs.Fields.Item(fieldName).Value, False, defaultValue)
             LiberarObjeto(oRs)
         Catch ex As Exception
-            Utilitario.Util_Log.Escribir_Log("getRSvalue Catch:" & ex.Message.ToString & "-QUERY: " & query, "FuncionesB1")
+            Utilitario.Util_Log.Escribir_Log("getRSvalue Catch:" & ex.Message & "-QUERY: " & query, "FuncionesB1")
         End Try
 
     End Function
@@ -176,12 +176,11 @@ Partial Public Class FuncionesB1
         Try
             ' The event object is read for both the target item and the chooser's SelectedObjects;
             ' only row 0 of the selection is used.
-            Dim oForm As Object = pVal
             If column = "" Then
                 ' With no column name, column index 0 of the selection is copied.
-                GetEventForm(pVal).Items.Item(pVal.ItemUID).Specific.String = oForm.SelectedObjects.GetValue(0, 0)
+                GetEventForm(pVal).Items.Item(pVal.ItemUID).Specific.String = pVal.SelectedObjects.GetValue(0, 0)
             Else
-                GetEventForm(pVal).Items.Item(pVal.ItemUID).Specific.String = oForm.SelectedObjects.GetValue(column, 0)
+                GetEventForm(pVal).Items.Item(pVal.ItemUID).Specific.String = pVal.SelectedObjects.GetValue(column, 0)
             End If
         Catch ex As Exception
 

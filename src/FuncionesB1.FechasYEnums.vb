@@ -53,12 +53,11 @@ Partial Public Class FuncionesB1
 
     ' Devuelve los objetos seleccionados en un ChooseFromList
     Public Function ObtenerSeleccionCFL(ByRef pVal As Object, ByVal oForm As Object) As Object
-        Dim oCFLEvento As Object = pVal
         Dim oCFL As Object
         ' The event's ChooseFromListUID names which list on the form raised it.
-        Dim sCFL_ID As String = oCFLEvento.ChooseFromListUID
+        Dim sCFL_ID As String = pVal.ChooseFromListUID
         oCFL = oForm.ChooseFromLists.Item(sCFL_ID)
-        Return oCFLEvento.SelectedObjects
+        Return pVal.SelectedObjects
     End Function
 
     Public Sub VincularCampo(ByVal sTabla As String, ByVal sCampo As String, ByVal sVinculo As String, ByVal tipo As TipoVinculo)
@@ -108,7 +107,7 @@ Partial Public Class FuncionesB1
 
             System.GC.Collect()
         Catch ex As Exception
-            Utilitario.Util_Log.Escribir_Log("VincularCampo , Error: " & ex.Message.ToString(), "FuncionesB1")
+            Utilitario.Util_Log.Escribir_Log("VincularCampo , Error: " & ex.Message, "FuncionesB1")
         Finally
             LiberarObjeto(oAux)
             LiberarObjeto(oUserFields)

@@ -92,7 +92,7 @@ Partial Public Class FuncionesB1
         Dim aFms As ArrayList
 
         ' The count is read once. Neither branch changes the collection before the loop ends.
-        nFormularios = CInt(fPappl.Forms.Count)
+        nFormularios = fPappl.Forms.Count
         aFms = New ArrayList
         For i = 0 To nFormularios - 1
             If eTipo = TipoObjeto.Standard Then

@@ -6,7 +6,7 @@ Partial Public Class FuncionesB1
     ''' </summary>
     Function getIdQuery(pQueryName As String, pCategoria As Integer) As Integer
         Try
-            Dim fBuscar As Object, oRec As Object
+            Dim fBuscar As Object
             Dim nValor As Integer = -1
 
             fBuscar = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
@@ -29,7 +29,7 @@ Partial Public Class FuncionesB1
             Return nValor
 
         Catch ex As Exception
-            Utilitario.Util_Log.Escribir_Log("getIdQuery , Error: " & ex.Message.ToString(), "FuncionesB1")
+            Utilitario.Util_Log.Escribir_Log("getIdQuery , Error: " & ex.Message, "FuncionesB1")
             Return -1
         End Try
     End Function
@@ -39,7 +39,7 @@ Partial Public Class FuncionesB1
     ''' </summary>
     Public Function getIdQuery2(ByVal pQueryName As String, ByVal pCategoria As Integer, ByVal pCompany As Object) As Integer
         Try
-            Dim fBuscar As Object, oRec As Object
+            Dim fBuscar As Object
             Dim nValor As Integer = -1
 
             fBuscar = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
@@ -56,14 +56,14 @@ Partial Public Class FuncionesB1
             Return nValor
 
         Catch ex As Exception
-            Utilitario.Util_Log.Escribir_Log("getIdQuery2 , Error: " & ex.Message.ToString(), "FuncionesB1")
+            Utilitario.Util_Log.Escribir_Log("getIdQuery2 , Error: " & ex.Message, "FuncionesB1")
             Return -1
         End Try
     End Function
 
     Public Function getIdQueryCat(ByVal pCategoryName As String) As Integer
         Try
-            Dim fBuscar As Object, oRec As Object
+            Dim fBuscar As Object
             Dim nValor As Integer = -1
 
             fBuscar = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
@@ -79,7 +79,7 @@ Partial Public Class FuncionesB1
 
             Return nValor
         Catch ex As Exception
-            Utilitario.Util_Log.Escribir_Log("getIdQueryCat , Error: " & ex.Message.ToString(), "FuncionesB1")
+            Utilitario.Util_Log.Escribir_Log("getIdQueryCat , Error: " & ex.Message, "FuncionesB1")
             Return -1
         End Try
     End Function
@@ -89,7 +89,7 @@ Partial Public Class FuncionesB1
     ''' </summary>
     Public Function getIdQueryCat2(ByVal pCategoryName As String, ByVal pCompany As Object) As Integer
         Try
-            Dim fBuscar As Object, oRec As Object
+            Dim fBuscar As Object
             Dim nValor As Integer = -1
 
             fBuscar = pCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
@@ -105,7 +105,7 @@ Partial Public Class FuncionesB1
 
             Return nValor
         Catch ex As Exception
-            Utilitario.Util_Log.Escribir_Log("getIdQueryCat2 , Error: " & ex.Message.ToString(), "FuncionesB1")
+            Utilitario.Util_Log.Escribir_Log("getIdQueryCat2 , Error: " & ex.Message, "FuncionesB1")
             Return -1
         End Try
     End Function
@@ -116,7 +116,7 @@ Partial Public Class FuncionesB1
     ''' </summary>
     Public Function getIdBusquedaF(ByVal pFormID As String, ByVal pItemID As String, Optional ByVal pColID As String = "-1") As Integer
         Try
-            Dim fBuscar As Object, query As String, oRec As Object
+            Dim fBuscar As Object, query As String
 
             fBuscar = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             If fCompany.DbServerType = BoDataServerTypes.dst_HANADB Then
@@ -133,7 +133,7 @@ Partial Public Class FuncionesB1
                 Return -1
             End If
         Catch ex As Exception
-            Utilitario.Util_Log.Escribir_Log("getIdBusquedaF , Error: " & ex.Message.ToString(), "FuncionesB1")
+            Utilitario.Util_Log.Escribir_Log("getIdBusquedaF , Error: " & ex.Message, "FuncionesB1")
             Return -1
         End Try
     End Function

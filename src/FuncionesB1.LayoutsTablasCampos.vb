@@ -73,7 +73,7 @@ Partial Public Class FuncionesB1
             End If
 
         Catch ex As Exception
-            Utilitario.Util_Log.Escribir_Log("ImportarLayout , Layout: " & nombreLayout & " - Error: " & ex.Message.ToString(), "FuncionesB1")
+            Utilitario.Util_Log.Escribir_Log("ImportarLayout , Layout: " & nombreLayout & " - Error: " & ex.Message, "FuncionesB1")
         End Try
 
 
@@ -116,7 +116,7 @@ Partial Public Class FuncionesB1
             LiberarObjeto(ServicioCompania)
 
         Catch ex As Exception
-            Utilitario.Util_Log.Escribir_Log("ExportarLayout , Layout: " & codigoLayout & " - Error: " & ex.Message.ToString(), "FuncionesB1")
+            Utilitario.Util_Log.Escribir_Log("ExportarLayout , Layout: " & codigoLayout & " - Error: " & ex.Message, "FuncionesB1")
         End Try
 
 
@@ -142,8 +142,8 @@ Partial Public Class FuncionesB1
                 ' as it was.
                 Dim tablaNueva As Object =
                     fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserTables)
-                tablaNueva.TableName = Format(nombreTabla)
-                tablaNueva.TableDescription = Format(descripcionTabla)
+                tablaNueva.TableName = nombreTabla
+                tablaNueva.TableDescription = descripcionTabla
                 tablaNueva.TableType = tipoTabla
 
                 Dim codigoError As Integer = 0
@@ -168,7 +168,7 @@ Partial Public Class FuncionesB1
 
 
         Catch ex As Exception
-            Utilitario.Util_Log.Escribir_Log("FUN_CreaTablas_Catch, " & nombreTabla & "-" & descripcionTabla & "-Error: " & ex.Message.ToString, "FuncionesB1")
+            Utilitario.Util_Log.Escribir_Log("FUN_CreaTablas_Catch, " & nombreTabla & "-" & descripcionTabla & "-Error: " & ex.Message, "FuncionesB1")
         End Try
     End Sub
 
@@ -271,7 +271,7 @@ Partial Public Class FuncionesB1
 
             End If
         Catch ex As Exception
-            Utilitario.Util_Log.Escribir_Log("FUN_CreaCampos_Catch, Nombre Tabla: " & nombreTabla & "- Nombre Campo: " & nombreCampo & "- Descripcion Campo: " & descripcionCampo & "-Error: " & ex.Message.ToString, "FuncionesB1")
+            Utilitario.Util_Log.Escribir_Log("FUN_CreaCampos_Catch, Nombre Tabla: " & nombreTabla & "- Nombre Campo: " & nombreCampo & "- Descripcion Campo: " & descripcionCampo & "-Error: " & ex.Message, "FuncionesB1")
 
         End Try
     End Sub

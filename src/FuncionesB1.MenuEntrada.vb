@@ -49,7 +49,7 @@ Partial Public Class FuncionesB1
                 fPappl.Menus.Item(mainMenu).SubMenus.Add(menuUid, caption, SAPbouiCOM.BoMenuType.mt_STRING, position)
             End If
         Catch ex As Exception
-            Utilitario.Util_Log.Escribir_Log("AddMenuEntry , Menu: " & menuUid & " - Error: " & ex.Message.ToString(), "FuncionesB1")
+            Utilitario.Util_Log.Escribir_Log("AddMenuEntry , Menu: " & menuUid & " - Error: " & ex.Message, "FuncionesB1")
         End Try
 
     End Sub

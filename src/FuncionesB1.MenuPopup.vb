@@ -53,7 +53,7 @@ Partial Public Class FuncionesB1
                 fPappl.Menus.Item("43520").SubMenus.Item(menuUid).Image = imageFile
             End If
         Catch ex As Exception
-            Utilitario.Util_Log.Escribir_Log("AddMenuPopup , Menu: " & menuUid & " - Error: " & ex.Message.ToString(), "FuncionesB1")
+            Utilitario.Util_Log.Escribir_Log("AddMenuPopup , Menu: " & menuUid & " - Error: " & ex.Message, "FuncionesB1")
         End Try
     End Sub
 

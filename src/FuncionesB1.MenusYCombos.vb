@@ -34,10 +34,8 @@ Partial Public Class FuncionesB1
 
     Public Sub FillFormCombo(ByVal formUid As String, ByVal itemUid As String, ByVal query As String, Optional ByVal addBlank As Boolean = False)
         Try
-            Dim counter As Integer = 0
             Dim oCombo As Object
             Dim oForm As Object
-            Dim text As String = Nothing
 
             oForm = fPappl.Forms.Item(formUid)
             oCombo = oForm.Items.Item(itemUid).Specific
@@ -53,7 +51,6 @@ Partial Public Class FuncionesB1
     Public Sub FillGridCombo(ByVal formUid As String, ByVal gridUid As String, ByVal columnUid As String, ByVal row As Integer, ByVal query As String, Optional ByVal addBlank As Boolean = False)
         Try
             Dim oCell As Object
-            Dim text As String = Nothing
             Dim oForm As Object
             Dim oGrid As Object
             Dim oColumn As Object
@@ -74,7 +71,7 @@ Partial Public Class FuncionesB1
         Try
             Dim firstValue As String = Nothing
             Dim oRecordset As Object
-            Dim lastIndex, index As Integer
+            Dim index As Integer
 
             If combo.ValidValues.Count > 0 Then
 

@@ -26,7 +26,7 @@ Partial Public Class FuncionesB1
             ' This runs whether or not Add returned an error code.
             LiberarObjeto(oItem)
         Catch ex As Exception
-            Utilitario.Util_Log.Escribir_Log("createQuery , Error: " & ex.Message.ToString(), "FuncionesB1")
+            Utilitario.Util_Log.Escribir_Log("createQuery , Error: " & ex.Message, "FuncionesB1")
         End Try
 
     End Sub
@@ -44,7 +44,7 @@ Partial Public Class FuncionesB1
                 LiberarObjeto(Category)
             End If
         Catch ex As Exception
-            Utilitario.Util_Log.Escribir_Log("createQueryCategory , Error: " & ex.Message.ToString(), "FuncionesB1")
+            Utilitario.Util_Log.Escribir_Log("createQueryCategory , Error: " & ex.Message, "FuncionesB1")
         End Try
     End Sub
 
@@ -63,7 +63,7 @@ Partial Public Class FuncionesB1
                 LiberarObjeto(Category)
             End If
         Catch ex As Exception
-            Utilitario.Util_Log.Escribir_Log("createQueryCategory , Error: " & ex.Message.ToString(), "FuncionesB1")
+            Utilitario.Util_Log.Escribir_Log("createQueryCategory , Error: " & ex.Message, "FuncionesB1")
         End Try
     End Sub
 
@@ -187,7 +187,6 @@ Partial Public Class FuncionesB1
                 oRecordset.DoQuery("select ""FieldID"" from CUFD where ""TableID"" = '" + Replace(tableID, "'", "''") + "' and ""AliasID"" = '" + Replace(AliasID, "'", "''") + "'")
             End If
 
-            FieldID = 0
             FieldID = oRecordset.Fields.Item(0).Value.ToString
 
             oItem = fCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
@@ -201,7 +200,7 @@ Partial Public Class FuncionesB1
             End If
 
         Catch ex As Exception
-            Utilitario.Util_Log.Escribir_Log("getCampo , Error: " + ex.Message.ToString, "FuncionesB1")
+            Utilitario.Util_Log.Escribir_Log("getCampo , Error: " + ex.Message, "FuncionesB1")
             getCampo = Nothing
         End Try
     End Function

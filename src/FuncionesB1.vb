@@ -35,7 +35,7 @@ Partial Public Class FuncionesB1
             objeto = Nothing
             GC.Collect()
         Catch ex As Exception
-            Utilitario.Util_Log.Escribir_Log("Release Catch:" & ex.Message.ToString(), "FuncionesB1")
+            Utilitario.Util_Log.Escribir_Log("Release Catch:" & ex.Message, "FuncionesB1")
         End Try
     End Sub
 #End Region
@@ -114,8 +114,8 @@ Partial Public Class FuncionesB1
             tablaSetup = fCompany.UserTables.Item("SS_SETUP")
             tablaSetup.Code = SiguienteCodigo("Code", "@SS_SETUP", "", 1)
             tablaSetup.Name = SiguienteCodigo("Code", "@SS_SETUP", "", 1)
-            tablaSetup.UserFields.Fields.Item("U_SS_ADDN").Value = addon.ToString()
-            tablaSetup.UserFields.Fields.Item("U_SS_VERS").Value = versionAddon.ToString()
+            tablaSetup.UserFields.Fields.Item("U_SS_ADDN").Value = addon
+            tablaSetup.UserFields.Fields.Item("U_SS_VERS").Value = versionAddon
             Dim consulta As String = ""
             If fCompany.DbServerType = SAPbobsCOM.BoDataServerTypes.dst_HANADB Then
                 ' The licence from this add-on's latest row (highest Code) is copied into the new
@@ -124,9 +124,9 @@ Partial Public Class FuncionesB1
             Else
                 consulta = "SELECT TOP 1  U_SS_LICEN FROM ""@SS_SETUP"" WHERE U_SS_ADDN = '" & Replace(addon, "'", "''") & "' ORDER BY Code DESC"
             End If
-            Dim licencia As String = getRSvalue(consulta, "U_SS_LICEN", "").ToString()
+            Dim licencia As String = getRSvalue(consulta, "U_SS_LICEN", "")
             If licencia <> "" Then
-                tablaSetup.UserFields.Fields.Item("U_SS_LICEN").Value = licencia.ToString()
+                tablaSetup.UserFields.Fields.Item("U_SS_LICEN").Value = licencia
             End If
             tablaSetup.Add()
             ' Add reports failure through the company error code rather than an exception. Zero
@@ -156,7 +156,7 @@ Partial Public Class FuncionesB1
             If cerrar = True Then
                 ' With cerrar set, nothing is loaded and the already-open form with this ID is
                 ' closed.
-                fPappl.Forms.Item(nombreFormulario.ToString()).Close()
+                fPappl.Forms.Item(nombreFormulario).Close()
             Else
                 'Carga de menu XML
                 Dim documentoXml As New Xml.XmlDocument()
