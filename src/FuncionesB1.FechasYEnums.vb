@@ -4,7 +4,7 @@ Partial Public Class FuncionesB1
     ' ----------------------------------------------------------------------------------------------------
     ' Description  : Convertir String a Fecha y Formatos de Fecha
     ' ----------------------------------------------------------------------------------------------------
-#Region " -    - "
+#Region " - StringToDate - "
     ' Convertir string de tipo "20120101" a fecha del tipo DateTime
     Public Function StringToDate(ByVal sFecha As String, ByRef dFecha As Date) As Boolean
         Dim oBridge As Object

@@ -1,4 +1,4 @@
-' Jobs J18-J22, J24, J25: the client's forms, items, grids, combos, menus and messages.
+' The client's forms, items, grids, combos, menus and messages.
 Public Class ClienteTests
     Inherits ConArranque
 
@@ -13,7 +13,7 @@ Public Class ClienteTests
     End Function
 
     <Fact>
-    Public Sub J18_FormsLoadedFoundCountedAndClosed()
+    Public Sub FormsLoadedFoundCountedAndClosed()
         F.CargarFormulario("PRUEBA")
         Dim formulario As SAPbouiCOM.Form = A.Aplicacion.Forms.Item("PRUEBA")
         Cargar("PRUEBA2", "PRUEBA")
@@ -35,7 +35,7 @@ Public Class ClienteTests
     End Sub
 
     <Fact>
-    Public Sub J18_CloseAllOfATypeOrOneById()
+    Public Sub FormsClosedAllOfATypeOrOneById()
         Cargar("C1", "CIERRE").Mode = BoFormMode.fm_UPDATE_MODE
         Cargar("C2", "CIERRE")
         Cargar("C3", "OTRO")
@@ -47,7 +47,7 @@ Public Class ClienteTests
     End Sub
 
     <Fact>
-    Public Sub J19_ItemsAddedPlainlyWithCaptionsAndPanes()
+    Public Sub ItemsAddedPlainlyWithCaptionsAndPanes()
         Dim formulario As SAPbouiCOM.Form = Cargar("ITEMS", "ITEMS")
         Assert.True(F.AddFormItem(formulario, BoFormItemTypes.it_STATIC, "lbl", "Etiqueta", 10, 20, 80, 14))
         Dim etiqueta As SAPbouiCOM.Item = formulario.Items.Item("lbl")
@@ -61,7 +61,7 @@ Public Class ClienteTests
     End Sub
 
     <Fact>
-    Public Sub J19_ItemsPlacedAbsoluteOrAgainstAReference()
+    Public Sub ItemsPlacedAbsoluteOrAgainstAReference()
         Dim formulario As SAPbouiCOM.Form = Cargar("LUGAR", "LUGAR")
         F.AddFormItem(formulario, BoFormItemTypes.it_STATIC, "ref", "Ref", 10, 20, 80, 14)
         Dim posicion = Function(item As SAPbouiCOM.Item) item.Left & "," & item.Top & "," & item.Width & "," & item.Height & "," & item.LinkTo
@@ -73,7 +73,7 @@ Public Class ClienteTests
     End Sub
 
     <Fact>
-    Public Sub J20_GridRowsHoldingTheValueRemoved()
+    Public Sub GridRowsHoldingTheValueRemoved()
         Dim tabla As SAPbouiCOM.DataTable = Cargar("GRID", "GRID").Items.Item("grdLin").Specific.DataTable
         tabla.Columns.AddRange({"Cod", "Est"})
         tabla.Rows.Add("1", "A")
@@ -85,7 +85,7 @@ Public Class ClienteTests
     End Sub
 
     <Fact>
-    Public Sub J21_CombosFilledFromQueriesAndTheirSelection()
+    Public Sub CombosFilledFromQueriesAndTheirSelection()
         A.Sql("INSERT INTO ODSC (AbsEntry, BankCode) VALUES (1, @p0), (2, @p1)", "B1", "B2")
         Dim formulario As SAPbouiCOM.Form = Cargar("COMBO", "COMBO")
         Dim combo As SAPbouiCOM.Specific = formulario.Items.Item("cmbTipo").Specific
@@ -102,7 +102,7 @@ Public Class ClienteTests
     End Sub
 
     <Fact>
-    Public Sub J22_ChooseFromListSelectionCopiedIntoTheItem()
+    Public Sub ChooseFromListSelectionCopiedIntoTheItem()
         Dim formulario As SAPbouiCOM.Form = Cargar("CFL", "CFL")
         Dim seleccion As New SAPbouiCOM.DataTable()
         seleccion.Columns.AddRange({"CardCode", "CardName"})
@@ -116,7 +116,7 @@ Public Class ClienteTests
     End Sub
 
     <Fact>
-    Public Sub J24_MenusAddedReplacedRemovedAndOpened()
+    Public Sub MenusAddedReplacedRemovedAndOpened()
         Dim menus As SAPbouiCOM.Menus = A.Aplicacion.Menus
         F.AddMenuPopup("Mi Add-On", "MIADDON", imageFile:="logo.png")
         F.AddMenuPopup("Mi Add-On 2", "MIADDON", imageFile:="logo.png")
@@ -141,7 +141,7 @@ Public Class ClienteTests
     End Sub
 
     <Fact>
-    Public Sub J25_StatusBarClearedLanguageAndYesNoQuestion()
+    Public Sub StatusBarClearedLanguageAndYesNoQuestion()
         A.Aplicacion.StatusBar.SetText("algo")
         F.LimpiarBarraEstado()
         Assert.Equal("", A.Aplicacion.StatusBar.Text)

@@ -1,4 +1,4 @@
-' Jobs J13-J17, J26-J28: queries, lookups, dates, another company, Excel workbooks and the log.
+' Queries, lookups, dates, another company, Excel workbooks and the log.
 Public Class ConsultasTests
     Inherits ConArranque
 
@@ -7,7 +7,7 @@ Public Class ConsultasTests
     End Sub
 
     <Fact>
-    Public Sub J13_RecordsetsAndValuesOnThisOrAnotherCompany()
+    Public Sub RecordsetsAndValuesOnThisOrAnotherCompany()
         Assert.Equal(2, F.getRS("SELECT 1 UNION ALL SELECT 2").RecordCount)
         Assert.Equal(3, F.getRSCompany("SELECT 1 UNION ALL SELECT 2 UNION ALL SELECT 3", A.Compania).RecordCount)
         Assert.Equal("2", F.getRSvalueCompany("SELECT 2 AS M", "M", A.Compania))
@@ -16,7 +16,7 @@ Public Class ConsultasTests
     End Sub
 
     <Fact>
-    Public Sub J14_DocEntryForEachKindOfDocument()
+    Public Sub DocEntryForEachKindOfDocument()
         A.Sql("INSERT INTO OINV (DocEntry, DocNum, DocSubType, IsIns) VALUES (1, 100, @p0, @p1), (2, 100, @p0, @p2), (3, 100, @p3, @p1)", "--", "N", "Y", "DN")
         A.Sql("INSERT INTO OQUT (DocEntry, DocNum) VALUES (4, 100)")
         A.Sql("INSERT INTO ORIN (DocEntry, DocNum) VALUES (5, 100)")
@@ -31,14 +31,14 @@ Public Class ConsultasTests
     End Sub
 
     <Fact>
-    Public Sub J15_BankAbsEntryByCode()
+    Public Sub BankAbsEntryByCode()
         A.Sql("INSERT INTO ODSC (AbsEntry, BankCode) VALUES (7, @p0)", "BCO'7")
         Assert.Equal(7, F.getIdBanco("BCO'7"))
         Assert.Equal(-1, F.getIdBanco("NADA"))
     End Sub
 
     <Fact>
-    Public Sub J16_AccountBetweenCodeNameFormatAndSegmented()
+    Public Sub AccountBetweenCodeNameFormatAndSegmented()
         A.Sql("INSERT INTO OACT (AcctCode, AcctName, FormatCode, Segment_0, Segment_1, Segment_2) VALUES (@p0, @p1, @p2, @p3, @p4, @p5)", "_SYS01", "Caja", "110001", "1", "100", "01")
         Assert.Equal("Caja", F.ConvertirCuenta("_SYS01", FuncionesB1.CampoCuenta.AcctCode, FuncionesB1.CampoCuenta.AcctName))
         Assert.Equal("110001", F.ConvertirCuenta("Caja", FuncionesB1.CampoCuenta.AcctName, FuncionesB1.CampoCuenta.FormatCode))
@@ -48,7 +48,7 @@ Public Class ConsultasTests
     End Sub
 
     <Fact>
-    Public Sub J17_DatesThroughTheCompanyAndOdbcLiteral()
+    Public Sub DatesThroughTheCompanyAndOdbcLiteral()
         Dim fecha As Date, texto As String = Nothing
         F.StringToDate("20120101", fecha)
         Assert.Equal(New Date(2012, 1, 1), fecha)
@@ -58,7 +58,7 @@ Public Class ConsultasTests
     End Sub
 
     <Fact>
-    Public Sub J26_AnotherCompanyConnectedQueriedAndDisconnected()
+    Public Sub AnotherCompanyConnectedQueriedAndDisconnected()
         Dim carpeta As String = Path.GetDirectoryName(A.Archivo)
         Dim otra As Object = F.ConnectCompany(carpeta, "otra", "manager", "clave", Nothing, "", "", 0, "")
         Assert.IsType(Of SAPbobsCOM.Company)(otra)
@@ -70,7 +70,7 @@ Public Class ConsultasTests
     End Sub
 
     <Fact>
-    Public Sub J27_WorkbookOpenedAndQueriedThroughAPreparedCommand()
+    Public Sub WorkbookOpenedAndQueriedThroughAPreparedCommand()
         A.Compania.ExcelDocsPath = AppContext.BaseDirectory
         Dim filas As Object = F.PrepareExcelQuery("SELECT Codigo, Nombre FROM [Hoja1$] WHERE Cantidad + 0 = 10 ORDER BY Codigo", "libro.xlsx").Execute()
         Dim leidas As New List(Of String)
@@ -83,7 +83,7 @@ Public Class ConsultasTests
     End Sub
 
     <Fact>
-    Public Sub J28_LinesAppendedToLogFiles()
+    Public Sub LinesAppendedToLogFiles()
         Dim carpeta As String = Path.GetDirectoryName(A.Archivo)
         Assert.True(F.WriteLog("uno" & vbLf, "prueba", carpeta))
         Assert.True(F.WriteLog("dos" & vbLf, "prueba", carpeta))

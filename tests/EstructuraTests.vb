@@ -1,4 +1,4 @@
-' Jobs J2-J8 and J29: the company's structure.
+' The company's structure.
 Public Class EstructuraTests
     Inherits ConArranque
 
@@ -13,7 +13,7 @@ Public Class EstructuraTests
     End Sub
 
     <Fact>
-    Public Sub J2_SetupTableThenVersionRows()
+    Public Sub SetupTableThenVersionRows()
         F.CreaTablaSetup()
         Assert.Equal(1L, A.Sql("SELECT COUNT(*) FROM OUTB WHERE TableName = @p0", "SS_SETUP"))
         Assert.False(F.ValidarVersion("ADDON", "20240101"))
@@ -26,7 +26,7 @@ Public Class EstructuraTests
     End Sub
 
     <Fact>
-    Public Sub J2_OlderNewerVersionsAndTheLicenceCarriedForward()
+    Public Sub OlderNewerVersionsAndTheLicenceCarriedForward()
         F.CreaTablaUsuario("SS_SETUP", "Setup", BoUTBTableType.bott_NoObject)
         Campos("@SS_SETUP", "SS_ADDN", "SS_VERS", "SS_LICEN")
         F.RegistrarVersion("OTRO", "20240101")
@@ -40,7 +40,7 @@ Public Class EstructuraTests
     End Sub
 
     <Fact>
-    Public Sub J3_UserTableCreatedOnce()
+    Public Sub UserTableCreatedOnce()
         F.CreaTablaUsuario("TBL3", "Tabla tres", BoUTBTableType.bott_NoObject)
         F.CreaTablaUsuario("TBL3", "Tabla tres", BoUTBTableType.bott_NoObject)
         Assert.Equal(1L, A.Sql("SELECT COUNT(*) FROM OUTB WHERE TableName = @p0 AND Descr = @p1", "TBL3", "Tabla tres"))
@@ -48,7 +48,7 @@ Public Class EstructuraTests
     End Sub
 
     <Fact>
-    Public Sub J4_UserFieldWithValidValuesDefaultAndMandatory()
+    Public Sub UserFieldWithValidValuesDefaultAndMandatory()
         F.CreaTablaUsuario("TBL4", "Tabla", BoUTBTableType.bott_NoObject)
         F.CreaCampoUsuario("@TBL4", "COLOR", "Color", BoFieldTypes.db_Alpha, BoFldSubTypes.st_None, BoYesNoEnum.tYES, {"R", "G"}, {"Rojo", "Verde"}, "G")
         Assert.Equal("Color|G|1", A.Sql("SELECT Descr || '|' || Dflt || '|' || Mandatory FROM CUFD WHERE TableID = @p0 AND AliasID = @p1", "@TBL4", "COLOR"))
@@ -57,7 +57,7 @@ Public Class EstructuraTests
     End Sub
 
     <Fact>
-    Public Sub J4_ValuesWithoutDescriptionsLinkedTableSubtypesExistingAndMissingTable()
+    Public Sub ValuesWithoutDescriptionsLinkedTableSubtypesExistingAndMissingTable()
         F.CreaTablaUsuario("TBL5", "Tabla", BoUTBTableType.bott_NoObject)
         F.CreaCampoUsuario("@TBL5", "TALLA", "Talla", BoFieldTypes.db_Alpha, BoFldSubTypes.st_None, BoYesNoEnum.tNO, {"S", "M"})
         Assert.Equal("S=S,M=M", A.Sql("SELECT group_concat(FldValue || '=' || Descr) FROM UFD1 WHERE TableID = @p0", "@TBL5"))
@@ -75,7 +75,7 @@ Public Class EstructuraTests
     End Sub
 
     <Fact>
-    Public Sub J5_ExistingFieldRewrittenMissingFieldNotMade()
+    Public Sub ExistingFieldRewrittenMissingFieldNotMade()
         F.CreaTablaUsuario("TBL6", "Tabla", BoUTBTableType.bott_NoObject)
         F.CreaCampoUsuario("@TBL6", "ESTADO", "Estado", BoFieldTypes.db_Alpha, BoFldSubTypes.st_None, BoYesNoEnum.tNO, {"A"})
         F.CreaCampos("@TBL6", "ESTADO", "Estado nuevo", BoFieldTypes.db_Alpha, BoFldSubTypes.st_None, BoYesNoEnum.tYES, {"B", "C"}, {"Bajo", "Cerrado"}, "C")
@@ -86,7 +86,7 @@ Public Class EstructuraTests
     End Sub
 
     <Fact>
-    Public Sub J6_FieldLookupsFoundAndNotFoundAndSchemaQualified()
+    Public Sub FieldLookupsFoundAndNotFoundAndSchemaQualified()
         F.CreaTablaUsuario("TBL7", "Tabla", BoUTBTableType.bott_NoObject)
         Campos("@TBL7", "UNO", "DOS")
         Assert.True(F.checkCampoBD("@TBL7", "DOS"))
@@ -109,7 +109,7 @@ Public Class EstructuraTests
     End Sub
 
     <Fact>
-    Public Sub J7_FieldLinkedToTableAndToUdo()
+    Public Sub FieldLinkedToTableAndToUdo()
         F.CreaTablaUsuario("TBL8", "Tabla", BoUTBTableType.bott_NoObject)
         Campos("@TBL8", "CLI", "DOC")
         F.VincularCampo("@TBL8", "CLI", "TBL3", FuncionesB1.TipoVinculo.TipoTabla)
@@ -123,7 +123,7 @@ Public Class EstructuraTests
     End Sub
 
     <Fact>
-    Public Sub J8_KeysOfOneAndSeveralColumnsUniqueRefusesDuplicates()
+    Public Sub KeysOfOneAndSeveralColumnsUniqueRefusesDuplicates()
         F.CreaTablaUsuario("TBL9", "Tabla", BoUTBTableType.bott_NoObject)
         Campos("@TBL9", "A", "B")
         F.CreaClave("K1", "@TBL9", {"A"}, BoYesNoEnum.tNO)
@@ -135,7 +135,7 @@ Public Class EstructuraTests
     End Sub
 
     <Fact>
-    Public Sub J29_SettingsRowStoredOnce()
+    Public Sub SettingsRowStoredOnce()
         F.CreaTablaUsuario("GS_Configuracion", "Configuracion", BoUTBTableType.bott_NoObject)
         Campos("@GS_Configuracion", "ws_FC", "ws_ND", "ws_NC", "ws_CE", "ws_RM", "ws_CL")
         F.GuardarConfiguracionServicios()

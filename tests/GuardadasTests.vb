@@ -1,4 +1,4 @@
-' Jobs J9-J12, J23: saved queries, formatted searches, alerts, report layouts and item texts.
+' Saved queries, formatted searches, alerts, report layouts and item texts.
 Public Class GuardadasTests
     Inherits ConArranque
 
@@ -7,7 +7,7 @@ Public Class GuardadasTests
     End Sub
 
     <Fact>
-    Public Sub J9_CategoriesAndQueriesMadeOnceAndFound()
+    Public Sub CategoriesAndQueriesMadeOnceAndFound()
         F.createQueryCategory("CAT1")
         F.createQueryCategory("CAT1")
         Assert.Equal(1L, A.Sql("SELECT COUNT(*) FROM OQCN WHERE CatName = @p0", "CAT1"))
@@ -23,7 +23,7 @@ Public Class GuardadasTests
     End Sub
 
     <Fact>
-    Public Sub J9_CreaQueryEmptiesItsCategoryFirstOrMakesIt()
+    Public Sub CreaQueryEmptiesItsCategoryFirstOrMakesIt()
         F.creaQuery("Q3", "SELECT 3", "CAT3", True)
         Dim cat3 As Integer = F.getIdQueryCat("CAT3")
         Assert.Equal("YYYYYYYYYYYYYYYYYYYY", A.Sql("SELECT PermMask FROM OQCN WHERE CategoryId = @p0", cat3))
@@ -35,7 +35,7 @@ Public Class GuardadasTests
     End Sub
 
     <Fact>
-    Public Sub J10_FormattedSearchOnAnItemRunsItsQuery()
+    Public Sub FormattedSearchOnAnItemRunsItsQuery()
         Assert.True(F.createFormBusquedaFrmt("BQ1", "SELECT 1", "139", "4"))
         Dim indice As Integer = F.getIdBusquedaF("139", "4")
         Dim consulta As Integer = F.getIdQuery("BQ1", F.getIdQueryCat("Busquedas Formateadas"))
@@ -45,7 +45,7 @@ Public Class GuardadasTests
     End Sub
 
     <Fact>
-    Public Sub J10_ReplacedOrKeptAutoRefreshByItemOrColumn()
+    Public Sub FormattedSearchReplacedOrKeptAutoRefreshByItemOrColumn()
         F.createFormBusquedaFrmt("BQ2", "SELECT 2", "140", "4")
         F.createFormBusquedaFrmt("BQ2", "SELECT 2", "140", "4", "-1", True, "5", False)
         Assert.Equal("0", A.Sql("SELECT group_concat(Refresh) FROM CSHS WHERE FormID = @p0", "140"))
@@ -56,14 +56,14 @@ Public Class GuardadasTests
     End Sub
 
     <Fact>
-    Public Sub J11_AlertEveryMinuteSentInternallyToTheUser()
+    Public Sub AlertEveryMinuteSentInternallyToTheUser()
         F.createAlertManagement_Documents("Alerta", 5, 3)
         Assert.Equal("Alerta|5|1|1|0", A.Sql("SELECT Name || '|' || QueryID || '|' || Active || '|' || FrequencyInterval || '|' || FrequencyType FROM Alerts"))
         Assert.Equal("3|1", A.Sql("SELECT UserCode || '|' || SendInternal FROM AlertRecipients"))
     End Sub
 
     <Fact>
-    Public Sub J12_LayoutExportedThenImportedOnlyWhenMissing()
+    Public Sub LayoutExportedThenImportedOnlyWhenMissing()
         Dim carpeta As String = Path.Combine(AppContext.BaseDirectory, "Forms")
         A.Sql("INSERT INTO RDOC (DocCode, DocName, QString) VALUES (@p0, @p1, @p2), (@p3, @p4, @p2)", "LAY1", "Factura", "SELECT 1", "LAY2", "Recibo")
         F.ExportarLayout("LAY1")
@@ -83,7 +83,7 @@ Public Class GuardadasTests
     End Sub
 
     <Fact>
-    Public Sub J23_ItemAndColumnTextsAddedThenUpdated()
+    Public Sub ItemAndColumnTextsAddedThenUpdated()
         Assert.True(F.GuardarTextoItem("139", "4", "Texto", bNegrita:=True))
         Assert.True(F.GuardarTextoItem("139", "4", "Otro", bCursiva:=True))
         Assert.True(F.GuardarTextoItem("139", "38", "Columna", "1"))

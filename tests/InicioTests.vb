@@ -6,7 +6,7 @@ Public Class InicioTests
     End Sub
 
     <Fact>
-    Public Sub J1_MainConnectsMakesTheFunctionsClassAndOpensContosoPlay()
+    Public Sub MainConnectsMakesTheFunctionsClassAndOpensContosoPlay()
         Dim titulo As String = Nothing
         Dim cerrar As EventHandler = Nothing
         cerrar = Sub()
@@ -21,7 +21,7 @@ Public Class InicioTests
     End Sub
 
     <Fact>
-    Public Sub J13_QueryValuesByNameAndIndexWithDefaults()
+    Public Sub QueryValuesByNameAndIndexWithDefaults()
         Assert.Equal("7", F.getRSvalue("SELECT 7 AS Siete", "Siete"))
         Assert.Equal("2", F.getRSvalueByIndex("SELECT 1, 2", 1))
         Assert.Equal("def", F.getRSvalue("SELECT FROM nada", "x", "def"))
