@@ -28,8 +28,8 @@ Partial Public Class FuncionesB1
                     If oUsrQueries.GetByKey(consultas.Fields.Item(0).Value, idCategoria) Then oUsrQueries.Remove()
                     consultas.MoveNext()
                 Loop
-                LiberarObjeto(oUsrQueries)
-                LiberarObjeto(consultas)
+                liberarObjeto(oUsrQueries)
+                liberarObjeto(consultas)
             End If
         Catch ex As Exception
             Utilitario.Util_Log.Escribir_Log("EliminarQuery , Error: " & ex.Message, "FuncionesB1")

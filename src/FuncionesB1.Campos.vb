@@ -39,7 +39,7 @@ Partial Public Class FuncionesB1
             If lRs_resultados.EoF = False Then
                 lb_existeCampo = True
             End If
-            LiberarObjeto(lRs_resultados)
+            liberarObjeto(lRs_resultados)
 
         Catch ex As Exception
             Utilitario.Util_Log.Escribir_Log("FUN_CreaCampos_checkCampoBD_Catch, Query: " & ls_consulta, "FuncionesB1")
@@ -78,7 +78,7 @@ Partial Public Class FuncionesB1
                 lRs_resultados.MoveNext()
             Loop
 
-            LiberarObjeto(lRs_resultados)
+            liberarObjeto(lRs_resultados)
             Marshal.ReleaseComObject(lRs_resultados)
             lRs_resultados = Nothing
             GC.Collect()
@@ -230,8 +230,8 @@ Partial Public Class FuncionesB1
         Finally
 
             ' Run a standard cleanup and collection.
-            LiberarObjeto(lRs_resultados)
-            LiberarObjeto(oFieldsMD)
+            liberarObjeto(lRs_resultados)
+            liberarObjeto(oFieldsMD)
 
 
         End Try
@@ -284,7 +284,7 @@ Partial Public Class FuncionesB1
 
             Finally
 
-                LiberarObjeto(oUserKeysMD)
+                liberarObjeto(oUserKeysMD)
 
             End Try
 
@@ -321,7 +321,7 @@ Partial Public Class FuncionesB1
             End If
 
 
-            LiberarObjeto(oUsrQueries)
+            liberarObjeto(oUsrQueries)
 
         Catch ex As Exception
         End Try

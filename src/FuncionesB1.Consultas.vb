@@ -30,7 +30,7 @@ Partial Public Class FuncionesB1
             Else
                 absEntry = -1
             End If
-            LiberarObjeto(oRecordSet)
+            liberarObjeto(oRecordSet)
 
         Catch ex As Exception
             absEntry = -1
@@ -63,7 +63,7 @@ Partial Public Class FuncionesB1
             Else
                 fieldId = -1
             End If
-            LiberarObjeto(oRecordSet)
+            liberarObjeto(oRecordSet)
         Catch ex As Exception
             ' The failing query text is logged with the message.
             Utilitario.Util_Log.Escribir_Log("getIdUserField , Error: " & ex.Message & " Qry: " & lsqlstr, "FuncionesB1")
@@ -125,7 +125,7 @@ Partial Public Class FuncionesB1
         Try
             Dim oRs = getRSCompany(query, company)
             getRSvalueCompany = ValorComoTexto(oRs.Fields.Item(fieldName).Value, False, defaultValue)
-            LiberarObjeto(oRs)
+            liberarObjeto(oRs)
         Catch ex As Exception
 
         End Try
@@ -137,7 +137,7 @@ Partial Public Class FuncionesB1
         Try
             Dim oRs = getRS(query)
             getRSvalue = ValorComoTexto(oRs.Fields.Item(fieldName).Value, False, defaultValue)
-            LiberarObjeto(oRs)
+            liberarObjeto(oRs)
         Catch ex As Exception
             Utilitario.Util_Log.Escribir_Log("getRSvalue Catch:" & ex.Message & "-QUERY: " & query, "FuncionesB1")
         End Try
@@ -149,7 +149,7 @@ Partial Public Class FuncionesB1
         Try
             Dim oRs = getRS(query)
             getRSvalueByIndex = ValorComoTexto(oRs.Fields.Item(fieldIndex).Value, False, defaultValue)
-            LiberarObjeto(oRs)
+            liberarObjeto(oRs)
         Catch ex As Exception
 
 

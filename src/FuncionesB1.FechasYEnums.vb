@@ -109,8 +109,8 @@ Partial Public Class FuncionesB1
         Catch ex As Exception
             Utilitario.Util_Log.Escribir_Log("VincularCampo , Error: " & ex.Message, "FuncionesB1")
         Finally
-            LiberarObjeto(oAux)
-            LiberarObjeto(oUserFields)
+            liberarObjeto(oAux)
+            liberarObjeto(oUserFields)
         End Try
     End Sub
 

@@ -294,7 +294,7 @@ Partial Public Class FuncionesB1
             ' only as False.
             GuardarTextoItem = False
         Finally
-            LiberarObjeto(oC)
+            liberarObjeto(oC)
         End Try
     End Function
 

@@ -24,7 +24,7 @@ Partial Public Class FuncionesB1
             If fBuscar.EoF = False Then
                 nValor = fBuscar.Fields.Item("Id").Value
             End If
-            LiberarObjeto(fBuscar)
+            liberarObjeto(fBuscar)
 
             Return nValor
 
@@ -51,7 +51,7 @@ Partial Public Class FuncionesB1
             If fBuscar.EoF = False Then
                 nValor = fBuscar.Fields.Item("Id").Value
             End If
-            LiberarObjeto(fBuscar)
+            liberarObjeto(fBuscar)
 
             Return nValor
 
@@ -75,7 +75,7 @@ Partial Public Class FuncionesB1
             If fBuscar.EoF = False Then
                 nValor = fBuscar.Fields.Item("Id").Value
             End If
-            LiberarObjeto(fBuscar)
+            liberarObjeto(fBuscar)
 
             Return nValor
         Catch ex As Exception
@@ -101,7 +101,7 @@ Partial Public Class FuncionesB1
             If fBuscar.EoF = False Then
                 nValor = fBuscar.Fields.Item("Id").Value
             End If
-            LiberarObjeto(fBuscar)
+            liberarObjeto(fBuscar)
 
             Return nValor
         Catch ex As Exception
@@ -175,7 +175,7 @@ Partial Public Class FuncionesB1
             If oRec.EoF = False Then
                 valor = oRec.Fields.Item("DocEntry").Value
             End If
-            LiberarObjeto(oRec)
+            liberarObjeto(oRec)
         Catch e As Exception
             valor = -1
         End Try

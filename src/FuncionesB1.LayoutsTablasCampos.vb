@@ -52,7 +52,7 @@ Partial Public Class FuncionesB1
 
             End If
 
-            LiberarObjeto(rset)
+            liberarObjeto(rset)
             rset = Nothing
 
             Marshal.ReleaseComObject(ServicioCompania)
@@ -69,7 +69,7 @@ Partial Public Class FuncionesB1
                 Dim consulta As String =
                     "UPDATE rdoc SET RDOC.QString = OUQR.QString FROM RDOC INNER JOIN OUQR ON RDOC.DocName = OUQR.QName WHERE DocName = '" & Replace(nombreLayout, "'", "''") & "'"
                 Dim resultado As Object = getRS(consulta)
-                LiberarObjeto(resultado)
+                liberarObjeto(resultado)
             End If
 
         Catch ex As Exception
@@ -110,10 +110,10 @@ Partial Public Class FuncionesB1
 
             Layout.ToXMLFile(rutaArchivo)
 
-            LiberarObjeto(Layout)
-            LiberarObjeto(LayoutParams)
-            LiberarObjeto(ServicioLayouts)
-            LiberarObjeto(ServicioCompania)
+            liberarObjeto(Layout)
+            liberarObjeto(LayoutParams)
+            liberarObjeto(ServicioLayouts)
+            liberarObjeto(ServicioCompania)
 
         Catch ex As Exception
             Utilitario.Util_Log.Escribir_Log("ExportarLayout , Layout: " & codigoLayout & " - Error: " & ex.Message, "FuncionesB1")
@@ -161,10 +161,10 @@ Partial Public Class FuncionesB1
                                                                     SAPbouiCOM.BoMessageTime.bmt_Short,
                                                                     SAPbouiCOM.BoStatusBarMessageType.smt_Success)
                 End If
-                LiberarObjeto(tablaNueva)
+                liberarObjeto(tablaNueva)
             End If
 
-            LiberarObjeto(tablasUsuario)
+            liberarObjeto(tablasUsuario)
 
 
         Catch ex As Exception

@@ -108,7 +108,7 @@ Partial Public Class FuncionesB1
             Else
                 firstValue = "Definir nuevo"
             End If
-            LiberarObjeto(oRecordset)
+            liberarObjeto(oRecordset)
         Catch ex As Exception
 
         End Try

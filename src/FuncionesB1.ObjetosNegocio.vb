@@ -24,7 +24,7 @@ Partial Public Class FuncionesB1
             End If
 
             ' This runs whether or not Add returned an error code.
-            LiberarObjeto(oItem)
+            liberarObjeto(oItem)
         Catch ex As Exception
             Utilitario.Util_Log.Escribir_Log("createQuery , Error: " & ex.Message, "FuncionesB1")
         End Try
@@ -41,7 +41,7 @@ Partial Public Class FuncionesB1
                 Category.Name = QueryCategoryName
                 Category.Permissions = permisos
                 Category.Add()
-                LiberarObjeto(Category)
+                liberarObjeto(Category)
             End If
         Catch ex As Exception
             Utilitario.Util_Log.Escribir_Log("createQueryCategory , Error: " & ex.Message, "FuncionesB1")
@@ -60,7 +60,7 @@ Partial Public Class FuncionesB1
                 Category.Name = QueryCategoryName
                 Category.Permissions = permisos
                 Category.Add()
-                LiberarObjeto(Category)
+                liberarObjeto(Category)
             End If
         Catch ex As Exception
             Utilitario.Util_Log.Escribir_Log("createQueryCategory , Error: " & ex.Message, "FuncionesB1")
@@ -85,7 +85,7 @@ Partial Public Class FuncionesB1
                 ok = False
             End If
 
-            LiberarObjeto(oFormSearch)
+            liberarObjeto(oFormSearch)
 
             ' A new object is used so that the added record does not carry over the key or values
             ' of the one just loaded.
@@ -125,7 +125,7 @@ Partial Public Class FuncionesB1
                     ' caller.
                     fCompany.GetLastError(errcode, descrip)
                 End If
-                LiberarObjeto(oFormSearch)
+                liberarObjeto(oFormSearch)
             End If
 
             salida = True

@@ -29,7 +29,7 @@ Partial Public Class FuncionesB1
     End Sub
 
 #Region "Dispose objetos"
-    Public Sub LiberarObjeto(objeto As Object)
+    Public Sub liberarObjeto(objeto As Object)
         Try
             Runtime.InteropServices.Marshal.ReleaseComObject(objeto)
             objeto = Nothing
@@ -80,7 +80,7 @@ Partial Public Class FuncionesB1
                         resultado = True
                     End If
                 End If
-                LiberarObjeto(rstEstructuras)
+                liberarObjeto(rstEstructuras)
             End If
 
         Catch ex As Exception
